@@ -1,0 +1,5 @@
+Namespace MAP
+Class Application
+
+End Class
+End Namespace

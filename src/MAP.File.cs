@@ -1,0 +1,66 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+
+namespace MAP 
+{
+    public class File 
+    {
+        private readonly string filePath;
+        private readonly List<string> content;
+        private readonly List<int> invalidAtIndex = new List<int>();
+
+
+        public File(string filePath) 
+        {
+            this.filePath = filePath;
+            content = System.IO.File.ReadLines(filePath).ToList();
+            for (int i = 0; i < content.Count; i++)
+            {
+                invalidAtIndex.Add(CommandStructure.CommandIsInvalidAtIndex(content[i]));
+            }
+        }
+
+        public bool SaveToDisk() 
+        {
+            try
+            {
+                System.IO.File.WriteAllLines(filePath, content);
+                return true;
+            }
+            catch
+            {
+                return false;
+            }
+        }
+
+        public int LinesAmount => content.Count;
+
+        public string GetLine(int lineNumber) 
+        {
+            return content[lineNumber];
+        }
+
+        public void UpdateLine(int lineNumber, Func<string, string> function) 
+        {
+            content[lineNumber] = function(content[lineNumber]);
+            invalidAtIndex[lineNumber] = CommandStructure.CommandIsInvalidAtIndex(content[lineNumber]);
+        }
+        public void InsertLine(int lineNumber, string line)
+        {
+            content.Insert(lineNumber, line);
+            invalidAtIndex.Insert(lineNumber, CommandStructure.CommandIsInvalidAtIndex(line));
+        }
+        public void RemoveLine(int lineNumber)
+        {
+            content.RemoveAt(lineNumber);
+            invalidAtIndex.RemoveAt(lineNumber);
+        }
+
+        public int InvalidAtIndex(int lineNumber) 
+        {
+            return invalidAtIndex[lineNumber];
+        }
+    }
+}

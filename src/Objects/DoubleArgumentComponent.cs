@@ -1,0 +1,33 @@
+using System;
+
+namespace MAP.Objects
+{
+    public class DoubleArgumentComponent : Argument
+    {
+        public DoubleArgumentComponent(string name) : base(name) { }
+
+        public override string[] GetSuggestions(string input)
+        {
+            return new string[0];
+        }
+
+        public override bool ValidateInput(string input, out int charactersValidated)
+        {
+            input = input.IndexOf(' ') == -1 ? input : input.Substring(0, input.IndexOf(' '));//just parse first
+            charactersValidated = 0;
+
+            bool suffixed = input.EndsWith("d");
+            if (suffixed)
+                input = input.Substring(0, input.Length - 1);
+
+            bool validated = double.TryParse(input, out double _);
+
+            if (validated)
+            {
+                charactersValidated = input.Length + (suffixed ? 1 : 0);
+            }
+
+            return validated;
+        }
+    }
+}

@@ -1,0 +1,26 @@
+namespace MAP.Objects
+{
+    public class FloatArgumentComponent : Argument
+    {
+        public FloatArgumentComponent(string name) : base(name)
+        {
+        }
+
+        public override string[] GetSuggestions(string input)
+        {
+            return new string[0];
+        }
+
+        public override bool ValidateInput(string input, out int charactersValidated)
+        {
+            input = input.IndexOf(' ') == -1 ? input : input.Substring(0, input.IndexOf(' '));
+            charactersValidated = 0;
+            if (float.TryParse(input, out _))
+            {
+                charactersValidated = input.Length;
+                return true;
+            }
+            return false;
+        }
+    }
+}

@@ -1,0 +1,31 @@
+namespace MAP.Objects
+{
+    public class JsonTextArgumentComponent : Argument
+    {
+        public JsonTextArgumentComponent(string name) : base(name)
+        {
+        }
+
+        public override string[] GetSuggestions(string input)
+        {
+            return new string[0];
+        }
+
+        public override bool ValidateInput(string input, out int charactersValidated)
+        {
+            if (input.StartsWith("["))
+            {
+                charactersValidated = input.IndexOf("]", 1) + 1;
+            }
+            else if (input.StartsWith("{"))
+            {
+                charactersValidated = input.IndexOf("}", 1) + 1;
+            }
+            else
+            {
+                charactersValidated = 0;
+            }
+            return charactersValidated > 0;
+        }
+    }
+}
