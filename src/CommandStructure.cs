@@ -124,6 +124,7 @@ namespace MAP
             Lists = new Dictionary<string, ICollection<string>>()
             {
                 { DynamicList.BOSSBAR_IDS,       new List<string>() },
+                { DynamicList.CRITERIA,          new List<string>() },
                 { DynamicList.SCOREBOARD_NAMES,  new List<string>() },
                 { DynamicList.STORAGE_NAMES,     new List<string>() },
                 { DynamicList.TAGS,              new List<string>() },

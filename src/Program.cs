@@ -24,7 +24,7 @@ namespace MAP
                 return;
             }
             string filePath = arguments[0];
-            if (!File.Exists(filePath) || !Path.GetExtension(filePath).Equals(".mcfunction"))
+            if (!System.IO.File.Exists(filePath) || !Path.GetExtension(filePath).Equals(".mcfunction"))
             {
                 MessageBox.Show("Tried to open M.A.P. with a file that is not a .mcfuntion file.", "M.A.P. Error");
                 return;

@@ -16,7 +16,7 @@ namespace MAP.Configuration
             Dictionary<string, ICollection<string>> lists = new Dictionary<string, ICollection<string>>();
             foreach (string file in Directory.GetFiles(Path.Combine(ExecutableDirectory, "CommandStructure", "1.19.2", "StaticLists")))
             {
-                List<string> lines = File.ReadAllText(file).Split(new string[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries).ToList();
+                List<string> lines = System.IO.File.ReadAllText(file).Split(new string[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries).ToList();
                 List<string> lineswithoutMinecraftNames = lines.Where(fileLine => fileLine.StartsWith("minecraft:")).Select(fileLine => fileLine.Substring("minecraft:".Length)).ToList();
                 List<string> tagLines = lines.Where(fileLine => fileLine.StartsWith("#minecraft:")).Select(fileLine => "#" + fileLine.Substring("#minecraft:".Length)).ToList();
                 lines.AddRange(lineswithoutMinecraftNames);

@@ -146,7 +146,7 @@ namespace MAP.Objects
                         {
                             int charactersCommandValidated = 0;
                             Component subCommand = command.GetComponent(input.Substring(copy_startAtIndex), out int subCommandStartAtIndex, out List<Component> subCommandComponentsAfter);
-                            subCommand?.ValidateInput(input.Substring(subCommandStartAtIndex), out charactersCommandValidated);
+                            subCommand?.ValidateInput(input.Substring(copy_startAtIndex + subCommandStartAtIndex), out charactersCommandValidated);
                             return new Tuple<List<Component>, int>(subCommandComponentsAfter, subCommandStartAtIndex + charactersCommandValidated);
                         })
                         .ToList();
