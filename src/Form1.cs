@@ -702,7 +702,7 @@ namespace MAP
                 file.UpdateLine(caretLine, line => line.Substring(0, caretChar) + textLines[0]);
                 for (int i = 1; i < textLines.Length; i++)
                 {
-                    file.InsertLine(caretLine + 1, textLines[i]);
+                    file.InsertLine(caretLine + i, textLines[i]);
                 }
                 caretLine += textLines.Length - 1;
                 caretChar = textLines.Last().Length;

@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 
 namespace MAP.Objects
 {
@@ -27,6 +28,7 @@ namespace MAP.Objects
                 ? input.Substring(nextSpaceIndex + 1)
                 : input.Substring(nextSpaceIndex + 1, afterSpaceIndex - (nextSpaceIndex + 1));
 
+            bool validated = new[] { firstArg, secondArg }.All(angle => double.TryParse(angle.StartsWith("~") ? angle.Substring(1).PadLeft(1, '0') : angle, out double _));
             //remove preceding tilde and account for it in charactersValidated
             int tildeCount = 0;
             if (firstArg.Length > 0 && firstArg[0].Equals('~'))
@@ -40,9 +42,6 @@ namespace MAP.Objects
                 secondArg = secondArg.Substring(1);//remove preceding tilde
                 tildeCount++;
             }
-
-            bool validated = double.TryParse(firstArg, out double _) &&
-                             double.TryParse(secondArg, out double _);
 
             if (validated)
             {

@@ -28,6 +28,7 @@ namespace MAP.Objects
                 ? input.Substring(nextSpaceIndex + 1)
                 : input.Substring(nextSpaceIndex + 1, afterSpaceIndex - (nextSpaceIndex + 1));
 
+            bool validated = new[] { firstArg, secondArg }.All(coordinate => float.TryParse(validPrefixes.Contains(coordinate.FirstOrDefault()) ? coordinate.Substring(1).PadLeft(1, '0') : coordinate, out float _));
             int prefixes = 0;
 
             if (firstArg.Length > 0 && validPrefixes.Contains(firstArg[0]))
@@ -41,9 +42,6 @@ namespace MAP.Objects
                 secondArg = secondArg.Substring(1);
                 prefixes++;
             }
-
-            bool validated = float.TryParse(firstArg, out float _) &&
-                             float.TryParse(secondArg, out float _);
 
             if (validated)
             {

@@ -20,7 +20,7 @@ namespace MAP.Objects
             if (prefixed)
                 input = input.Substring(1);
 
-            bool validated = float.TryParse(input, out float _);
+            bool validated = float.TryParse(prefixed ? input.PadLeft(1, '0') : input, out float _);
 
             if (validated)
             {

@@ -30,6 +30,7 @@ namespace MAP.Objects
                 ? input.Substring(secondSpaceIndex + 1)
                 : input.Substring(secondSpaceIndex + 1, thirdSpaceIndex - (secondSpaceIndex + 1));
 
+            bool validated = new[] { firstArg, secondArg, thirdArg }.All(coordinate => float.TryParse(validPrefixes.Contains(coordinate.FirstOrDefault()) ? coordinate.Substring(1).PadLeft(1, '0') : coordinate, out float _));
             int prefixes = 0;
 
             if (firstArg.Length > 0 && validPrefixes.Contains(firstArg[0]))
@@ -49,10 +50,6 @@ namespace MAP.Objects
                 thirdArg = thirdArg.Substring(1);
                 prefixes++;
             }
-
-            bool validated = float.TryParse(firstArg, out float _) &&
-                             float.TryParse(secondArg, out float _) &&
-                             float.TryParse(thirdArg, out float _);
 
             if (validated)
             {

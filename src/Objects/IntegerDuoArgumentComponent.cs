@@ -26,6 +26,7 @@ namespace MAP.Objects
             int indexOfSpace2 = input.IndexOf(' ', indexOfSpace1 + 1);
             string input1 = input.Substring(0, indexOfSpace1);
             string input2 = indexOfSpace2 == -1 ? input.Substring(indexOfSpace1 + 1) : input.Substring(indexOfSpace1 + 1, indexOfSpace2 - (indexOfSpace1 + 1));
+            bool isValid = new[] { input1, input2 }.All(coordinate => int.TryParse(relativeCharacters.Contains(coordinate.FirstOrDefault()) ? coordinate.Substring(1).PadLeft(1, '0') : coordinate, out _));
             int relativeSymbols = 0;
             if (input1.Length > 0 && relativeCharacters.Contains(input1[0]))
             {
@@ -37,7 +38,6 @@ namespace MAP.Objects
                 input2 = input2.Substring(1);
                 relativeSymbols++;
             }
-            bool isValid = int.TryParse(input1, out _) && int.TryParse(input2, out _);
             if (isValid)
             {
                 charactersValidated = input1.Length + 1 + input2.Length + relativeSymbols;

@@ -28,6 +28,7 @@ namespace MAP.Objects
             string input1 = input.Substring(0, indexOfSpace1);
             string input2 = input.Substring(indexOfSpace1 + 1, indexOfSpace2 - (indexOfSpace1 + 1));
             string input3 = indexOfSpace3 == -1 ? input.Substring(indexOfSpace2 + 1) : input.Substring(indexOfSpace2 + 1, indexOfSpace3 - (indexOfSpace2 + 1));
+            bool isValid = new[] { input1, input2, input3 }.All(coordinate => int.TryParse(relativeCharacters.Contains(coordinate.FirstOrDefault()) ? coordinate.Substring(1).PadLeft(1, '0') : coordinate, out _));
             int relativeSymbols = 0;
             if (input1.Length > 0 && relativeCharacters.Contains(input1[0]))
             {
@@ -44,7 +45,6 @@ namespace MAP.Objects
                 input3 = input3.Substring(1);
                 relativeSymbols++;
             }
-            bool isValid = int.TryParse(input1, out _) && int.TryParse(input2, out _) && int.TryParse(input3, out _);
             if (isValid)
             {
                 charactersValidated = input1.Length + 1 + input2.Length + 1 + input3.Length + relativeSymbols;
