@@ -4,8 +4,8 @@ Namespace MAP
 Public Class ColorScheme
     Implements INotifyPropertyChanged
 
-    Private form As MeterMapForm
-    Public Sub New(ByVal form As MeterMapForm)
+    Private form As MainWindow
+    Public Sub New(ByVal form As MainWindow)
         Me.form = form
     End Sub
     Public ReadOnly Property BackgroundBrush() As Brush

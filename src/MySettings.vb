@@ -221,4 +221,12 @@ End Class
 End Namespace
 
 Namespace My
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.MAP.MySettings
+            Get
+                Return Global.MAP.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace

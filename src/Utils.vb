@@ -22,6 +22,7 @@ Public Module ProxyExtentions
             Return CompareEnum.Less
         End If
     End Function
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function isEqual(ByVal FirstValue As Double, ByVal SecondValue As Double) As Boolean
         Return CompareWithRound(FirstValue, SecondValue) = CompareEnum.Equal
     End Function
@@ -62,9 +63,11 @@ Public Module ProxyExtentions
 #End Region
 
 #Region "IsNullOrEmpty"
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function IsNullOrEmpty(ByVal InputValue As String) As Boolean
         Return String.IsNullOrEmpty(InputValue)
     End Function
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function IsNotNullOrEmpty(ByVal InputValue As String) As Boolean
         Return Not IsNullOrEmpty(InputValue)
     End Function
