@@ -249,7 +249,7 @@ namespace MAP
             {
                 clickPosition.X -= lineNumberWidth;
                 caretChar = clickPosition.X / charWidth;
-                caretLine = Math.Min(clickPosition.Y / charHeight, file.LinesAmount - 1);
+                caretLine = Math.Min(topmostVisibelLineIndex + clickPosition.Y / charHeight, file.LinesAmount - 1);
                 if (file.GetLine(caretLine).Length <= caretChar || caretChar < 0)
                 {
                     caretChar = file.GetLine(caretLine).Length;
@@ -270,7 +270,7 @@ namespace MAP
             Point position = PointToClient(Control.MousePosition);
             position.X -= lineNumberWidth;
             caretChar = position.X / charWidth;
-            caretLine = Math.Max(0, Math.Min(position.Y / charHeight, file.LinesAmount - 1));
+            caretLine = Math.Max(0, Math.Min(topmostVisibelLineIndex + position.Y / charHeight, file.LinesAmount - 1));
             if (file.GetLine(caretLine).Length <= caretChar || caretChar < 0)
             {
                 caretChar = file.GetLine(caretLine).Length;
@@ -728,7 +728,7 @@ namespace MAP
                 for (int lineIndex = startLine; lineIndex <= endLine; lineIndex++)
                 {
                     int lineEnd = lineIndex == endLine ? endChar : file.GetLine(lineIndex).Length;
-                    graphics.FillRectangle(Brush.TEXT_SELECTION_BACKGROUND, lineNumberWidth + MAGIC_3 + startChar * charWidth, lineIndex * charHeight + MAGIC_1, (lineEnd - startChar) * charWidth, charHeight);
+                    graphics.FillRectangle(Brush.TEXT_SELECTION_BACKGROUND, lineNumberWidth + MAGIC_3 + startChar * charWidth, (lineIndex - topmostVisibelLineIndex) * charHeight + MAGIC_1, (lineEnd - startChar) * charWidth, charHeight);
                     startChar = 0;
                 }
             }
@@ -758,7 +758,7 @@ namespace MAP
 
                 if (line.Trim().Length > 0 && line.Length == invalidIndex)
                 {
-                    if (row != caretLine || caretChar != line.Length)
+                    if (lineIndex != caretLine || caretChar != line.Length)
                     {
                         TextRenderer.DrawText(graphics, "~", font, new Point(lineNumberWidth + line.Length * charWidth, row * charHeight), Color.ERROR);
                     }
