@@ -146,8 +146,8 @@ Namespace DevExpress.Xpf.Docking
         Inherits ContentControl
         Public Property Caption As String
         Public Property ItemWidth As Double
-        Public Property AllowClose As Boolean = True
-        Public Property ShowCaption As Boolean = True
+        Public Property AllowClose As Boolean
+        Public Property ShowCaption As Boolean
     End Class
 End Namespace
 

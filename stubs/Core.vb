@@ -16,8 +16,8 @@ Imports System.Windows.Markup
 Namespace DevExpress.Xpf.Core
     Public Class DXWindow
         Inherits Window
-        Public Property IsMinimizeButtonVisible As Boolean = True
-        Public Property IsRestoreButtonVisible As Boolean = True
+        Public Property IsMinimizeButtonVisible As Boolean
+        Public Property IsRestoreButtonVisible As Boolean
     End Class
 
     Public NotInheritable Class DXMessageBox
@@ -28,10 +28,6 @@ Namespace DevExpress.Xpf.Core
 
     Public Class ThemeChangedRoutedEventArgs
         Inherits RoutedEventArgs
-        Public Sub New(themeName As String)
-            Me.ThemeName = themeName
-        End Sub
-        Public ReadOnly Property ThemeName As String
     End Class
 
     Public Delegate Sub ThemeChangedRoutedEventHandler(sender As Object, e As ThemeChangedRoutedEventArgs)
@@ -49,7 +45,7 @@ Namespace DevExpress.Xpf.Core
                 If value = applicationThemeNameField Then Return
                 applicationThemeNameField = value
                 For Each handler In handlers.ToArray()
-                    handler.Value.Invoke(handler.Key, New ThemeChangedRoutedEventArgs(value))
+                    handler.Value.Invoke(handler.Key, New ThemeChangedRoutedEventArgs())
                 Next
             End Set
         End Property
