@@ -233,6 +233,7 @@ namespace MAP
             {
                 file = new File(droppedFiles[0]);
                 topmostVisibelLineIndex = 0;
+                caretLine = caretChar = caretChangedChar = caretSelectionStartLine = caretSelectionStartChar = 0;
                 Text = "M.A.P. (" + droppedFiles[0] + ")";
                 Invalidate();
                 return;
@@ -624,6 +625,7 @@ namespace MAP
                     {
                         file.RemoveLine(caretLine);
                         caretLine = Math.Min(caretLine, file.LinesAmount - 1);
+                        keepSelection = false;
                     }
                 }
 

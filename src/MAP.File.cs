@@ -16,6 +16,7 @@ namespace MAP
         {
             this.filePath = filePath;
             content = System.IO.File.ReadLines(filePath).ToList();
+            if (content.Count == 0) content.Add(string.Empty);
             for (int i = 0; i < content.Count; i++)
             {
                 invalidAtIndex.Add(CommandStructure.CommandIsInvalidAtIndex(content[i]));
@@ -56,6 +57,7 @@ namespace MAP
         {
             content.RemoveAt(lineNumber);
             invalidAtIndex.RemoveAt(lineNumber);
+            if (content.Count == 0) InsertLine(0, string.Empty);
         }
 
         public int InvalidAtIndex(int lineNumber) 

@@ -9,13 +9,19 @@ namespace MAP.Tests
     public class Form1Tests : IDisposable
     {
         private const BindingFlags Private = BindingFlags.NonPublic | BindingFlags.Instance;
-        private readonly Form1 form;
-        private readonly SpecialTextbox input;
+        private Form1 form;
+        private SpecialTextbox input;
 
         public Form1Tests()
         {
             EditorData.Load();
-            form = new Form1(EditorData.WriteFile("say one", "say two", "say three"));
+            Open(EditorData.WriteFile("say one", "say two", "say three"));
+        }
+
+        private void Open(string path)
+        {
+            form?.Dispose();
+            form = new Form1(path);
             input = (SpecialTextbox)typeof(Form1).GetField("textbox_input", Private).GetValue(form);
         }
 
@@ -25,9 +31,11 @@ namespace MAP.Tests
 
         private void Type(string text) => input.Text = text;
 
+        private File EditedFile() => (File)typeof(Form1).GetField("file", Private).GetValue(form);
+
         private string[] Lines()
         {
-            var file = (File)typeof(Form1).GetField("file", Private).GetValue(form);
+            var file = EditedFile();
             var lines = new string[file.LinesAmount];
             for (int i = 0; i < lines.Length; i++)
             {
@@ -95,6 +103,34 @@ namespace MAP.Tests
             Type("!");
 
             Assert.Equal(new[] { "say1", "say 2", "say 3! one", "say two", "say three" }, Lines());
+        }
+
+        [Fact]
+        public void ADroppedShorterFileIsEditedFromItsStart()
+        {
+            Press(Keys.Down);
+            Press(Keys.Down);
+            Press(Keys.End);
+            var drop = new DataObject(DataFormats.FileDrop, new[] { EditorData.WriteFile("kill @e") });
+            typeof(Control).GetMethod("OnDragDrop", Private).Invoke(form, new object[] { new DragEventArgs(drop, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy) });
+            Press(Keys.End);
+            Type("[type=pig]");
+
+            Assert.Equal(new[] { "kill @e[type=pig]" }, Lines());
+        }
+
+        [Fact]
+        public void AnEmptyFileAndACutOfTheOnlyLineLeaveALineToTypeIn()
+        {
+            string path = EditorData.WriteFile();
+            Open(path);
+            Type("say hi");
+            Assert.True(EditedFile().SaveToDisk());
+            Assert.Equal(new[] { "say hi" }, System.IO.File.ReadAllLines(path));
+
+            Press(Keys.X | Keys.Control);
+            Type("kill");
+            Assert.Equal(new[] { "kill" }, Lines());
         }
     }
 }
