@@ -203,7 +203,7 @@ namespace MAP
             commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("color"), Choice(new string[] { "blue", "green", "pink", "purple", "red", "white", "yellow" })));
             commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("max"), Integer("max")));
             commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("name"), String("name")));
-            commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("players"), PlayersSelector("targets")));
+            commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("players"), Optional(PlayersSelector("targets"))));
             commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("style"), Choice(new string[] { "notched_6", "notched_10", "notched_12", "notched_20", "progress" })));
             commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("value"), Integer("value")));
             commandList.Add(_Command(Literal("bossbar"), Literal("set"), FromLists("id", true, new string[] { DynamicList.BOSSBAR_IDS }), Literal("visible"), Boolean("visible")));
@@ -221,30 +221,70 @@ namespace MAP
             commandList.Add(_Command(Literal("data"), Literal("merge"), Literal("entity"), EntitySelector("target"), NbtCompound("nbt")));
             commandList.Add(_Command(Literal("data"), Literal("merge"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtCompound("nbt")));
 
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("append"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("append"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("append"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("append"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("append"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("append"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("append"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("append"), Literal("value"), NbtCompound("value")));
 
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("insert"), Integer("index"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("insert"), Integer("index"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("insert"), Integer("index"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("insert"), Integer("index"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("insert"), Integer("index"), Literal("value"), NbtCompound("value")));
 
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("merge"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("merge"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("merge"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("merge"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("merge"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("merge"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("merge"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("merge"), Literal("value"), NbtCompound("value")));
 
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("prepend"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("prepend"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("prepend"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("prepend"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("prepend"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("prepend"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("prepend"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("prepend"), Literal("value"), NbtCompound("value")));
 
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("set"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("set"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("set"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
-            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("set"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("block"), Integer3("targetPos"), NbtPath("targetPath"), Literal("set"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("entity"), EntitySelector("target"), NbtPath("targetPath"), Literal("set"), Literal("value"), NbtCompound("value")));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("block"), Integer3("sourcePos"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("entity"), EntitySelector("source"), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("set"), Literal("from"), Literal("storage"), FromLists("source", true, new string[] { DynamicList.STORAGE_NAMES }), Optional(NbtPath("sourcePath"))));
+            commandList.Add(_Command(Literal("data"), Literal("modify"), Literal("storage"), FromLists("target", true, new string[] { DynamicList.STORAGE_NAMES }), NbtPath("targetPath"), Literal("set"), Literal("value"), NbtCompound("value")));
 
             commandList.Add(_Command(Literal("data"), Literal("remove"), Literal("block"), Integer3("targetPos"), NbtPath("path")));
             commandList.Add(_Command(Literal("data"), Literal("remove"), Literal("entity"), EntitySelector("target"), NbtPath("path")));
@@ -260,7 +300,7 @@ namespace MAP
 
             commandList.Add(_Command(Literal("defaultgamemode"), Choice(new string[] { "adventure", "creative", "spectator", "survival" })));
 
-            commandList.Add(_Command(Literal("difficulty"), Choice(new string[] { "easy", "hard", "normal", "peaceful" })));
+            commandList.Add(_Command(Literal("difficulty"), Optional(Choice(new string[] { "easy", "hard", "normal", "peaceful" }))));
 
             commandList.Add(_Command(Literal("effect"), Literal("clear"), Optional(EntitiesSelector("targets")), Optional(FromLists("effect", false, new string[] { StaticList.EFFECTS }))));
             commandList.Add(_Command(Literal("effect"), Literal("give"), EntitiesSelector("targets"), FromLists("effect", false, new string[] { StaticList.EFFECTS }), Optional(Integer("seconds")), Optional(Integer("amplifier")), Optional(Boolean("hideParticles"))));
@@ -272,16 +312,16 @@ namespace MAP
             commandList.Add(_Command(Choice(new string[] { "experience", "xp" }), Choice(new string[] { "add", "set" }), PlayersSelector("targets"), Integer("amount"), Optional(Choice(new string[] { "levels", "points" }))));
             commandList.Add(_Command(Choice(new string[] { "experience", "xp" }), Literal("query"), PlayerSelector("target"), Choice(new string[] { "levels", "points" })));
 
-            commandList.Add(_Command(Literal("fill"), Integer3("from"), Integer3("to"), Integer3("block"), Optional(Choice(new string[] { "destroy", "hollow", "keep", "outline", "replace" }))));
-            commandList.Add(_Command(Literal("fill"), Integer3("from"), Integer3("to"), Integer3("block"), Literal("replace"), Optional(BlockPredicate("filter"))));
+            commandList.Add(_Command(Literal("fill"), Integer3("from"), Integer3("to"), BlockPredicate("block"), Optional(Choice(new string[] { "destroy", "hollow", "keep", "outline", "replace" }))));
+            commandList.Add(_Command(Literal("fill"), Integer3("from"), Integer3("to"), BlockPredicate("block"), Literal("replace"), Optional(BlockPredicate("filter"))));
 
             commandList.Add(_Command(Literal("forceload"), Choice(new string[] { "add", "remove" }), Integer2("from"), Optional(Integer2("to"))));
             commandList.Add(_Command(Literal("forceload"), Literal("remove"), Literal("all")));
-            commandList.Add(_Command(Literal("forceload"), Literal("query"), Integer2("pos")));
+            commandList.Add(_Command(Literal("forceload"), Literal("query"), Optional(Integer2("pos"))));
 
             commandList.Add(_Command(Literal("function"), FromLists("name", true, new string[] { DynamicList.FUNCTION_NAMES })));
 
-            commandList.Add(_Command(Literal("gamemode"), Choice(new string[] { "adventure", "creative", "spectator", "survival" }), PlayersSelector("targets")));
+            commandList.Add(_Command(Literal("gamemode"), Choice(new string[] { "adventure", "creative", "spectator", "survival" }), Optional(PlayersSelector("targets"))));
 
             commandList.Add(_Command(Literal("gamerule"), FromLists("ruleName", false, new string[] { StaticList.BOOLEAN_GAMERULES }), Optional(Boolean("value"))));
             commandList.Add(_Command(Literal("gamerule"), FromLists("ruleName", false, new string[] { StaticList.INTEGER_GAMERULES }), Optional(Integer("value"))));
@@ -303,7 +343,7 @@ namespace MAP
 
             commandList.Add(_Command(Literal("kick"), PlayersSelector("targets"), Optional(String("reason"))));
 
-            commandList.Add(_Command(Literal("kill"), EntitiesSelector("targets")));
+            commandList.Add(_Command(Literal("kill"), Optional(EntitiesSelector("targets"))));
 
             commandList.Add(_Command(Literal("list")));
             commandList.Add(_Command(Literal("list"), Literal("uuids")));
@@ -312,36 +352,36 @@ namespace MAP
             commandList.Add(_Command(Literal("locate"), Literal("structure"), FromLists("structure", false, new string[] { StaticList.STRUCTURE_NAMES, StaticList.STRUCTURE_TAGS })));
             commandList.Add(_Command(Literal("locate"), Literal("poi"), FromLists("poi", false, new string[] { StaticList.POIS })));
 
-            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), ItemPredicate("tool")));
+            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(ItemPredicate("tool"))));
             commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("loot"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES })));
             commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("kill"), EntitySelector("target")));
-            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("mine"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("mine"), ItemPredicate("tool")));
-            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), ItemPredicate("tool")));
+            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("mine"), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("give"), PlayersSelector("players"), Literal("mine"), Integer3("pos"), Optional(ItemPredicate("tool"))));
+            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(ItemPredicate("tool"))));
             commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("loot"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES })));
             commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("kill"), EntitySelector("target")));
-            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("mine"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("mine"), ItemPredicate("tool")));
-            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), ItemPredicate("tool")));
+            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("mine"), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("insert"), Integer3("targetPos"), Literal("mine"), Integer3("pos"), Optional(ItemPredicate("tool"))));
+            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(ItemPredicate("tool"))));
             commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("loot"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES })));
             commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("kill"), EntitySelector("target")));
-            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("mine"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("mine"), ItemPredicate("tool")));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), ItemPredicate("tool")));
+            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("mine"), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("spawn"), Float3("targetPos"), Literal("mine"), Integer3("pos"), Optional(ItemPredicate("tool"))));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(ItemPredicate("tool"))));
             commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("loot"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES })));
             commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("kill"), EntitySelector("target")));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("mine"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("mine"), ItemPredicate("tool")));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), ItemPredicate("tool")));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("mine"), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("block"), Integer3("targetPos"), FromLists("slot", false, new string[] { StaticList.BLOCK_SLOTS }), Literal("mine"), Integer3("pos"), Optional(ItemPredicate("tool"))));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("fish"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES }), Integer3("pos"), Optional(ItemPredicate("tool"))));
             commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("loot"), FromLists("loot_table", false, new string[] { StaticList.LOOT_TABLES })));
             commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("kill"), EntitySelector("target")));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("mine"), Choice(new string[] { "mainhand", "offhand" })));
-            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("mine"), ItemPredicate("tool")));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("mine"), Integer3("pos"), Optional(Choice(new string[] { "mainhand", "offhand" }))));
+            commandList.Add(_Command(Literal("loot"), Literal("replace"), Literal("entity"), EntitiesSelector("entities"), FromLists("slot", false, new string[] { StaticList.ENTITY_SLOTS }), Literal("mine"), Integer3("pos"), Optional(ItemPredicate("tool"))));
 
             commandList.Add(_Command(Literal("me"), String("action")));
             commandList.Add(_Command(Choice(new string[] { "msg", "tell", "w" }), PlayersSelector("targets"), String("message")));
@@ -378,7 +418,7 @@ namespace MAP
             commandList.Add(_Command(Literal("say"), String("message")));
 
             commandList.Add(_Command(Literal("schedule"), Literal("clear"), FromLists("function", true, new string[] { DynamicList.FUNCTION_NAMES })));
-            commandList.Add(_Command(Literal("schedule"), Literal("function"), FromLists("function", true, new string[] { DynamicList.FUNCTION_NAMES }), TimeArgument("time"), Choice(new string[] { "append", "replace" })));
+            commandList.Add(_Command(Literal("schedule"), Literal("function"), FromLists("function", true, new string[] { DynamicList.FUNCTION_NAMES }), TimeArgument("time"), Optional(Choice(new string[] { "append", "replace" }))));
 
             commandList.Add(_Command(Literal("scoreboard"), Literal("objectives"), Literal("list")));
             commandList.Add(_Command(Literal("scoreboard"), Literal("objectives"), Literal("add"), FromLists("objective", true, new string[] { DynamicList.SCOREBOARD_NAMES }), FromLists("criteria", false, new string[] { StaticList.SCOREBOARD_CRITERIA }), Optional(JsonText("displayName"))));
@@ -397,13 +437,13 @@ namespace MAP
 
             commandList.Add(_Command(Literal("seed")));
 
-            commandList.Add(_Command(Literal("setblock"), Integer3("pos"), BlockPredicate("block"), Choice(new string[] { "destroy", "keep", "replace" })));
+            commandList.Add(_Command(Literal("setblock"), Integer3("pos"), BlockPredicate("block"), Optional(Choice(new string[] { "destroy", "keep", "replace" }))));
 
             commandList.Add(_Command(Literal("setworldspawn"), Optional(Integer3("pos")), Optional(FloatRotation("angle"))));
 
-            commandList.Add(_Command(Literal("spawnpoint"), PlayersSelector("targets"), Optional(Integer3("pos")), Optional(FloatRotation("angle"))));
+            commandList.Add(_Command(Literal("spawnpoint"), Optional(PlayersSelector("targets")), Optional(Integer3("pos")), Optional(FloatRotation("angle"))));
 
-            commandList.Add(_Command(Literal("spectate"), EntitySelector("target"), Optional(PlayerSelector("player"))));
+            commandList.Add(_Command(Literal("spectate"), Optional(EntitySelector("target")), Optional(PlayerSelector("player"))));
 
             commandList.Add(_Command(Literal("spreadplayers"), Float2("center"), Float("spreadDistance"), Float("maxRange"), Boolean("respectTeams"), EntitiesSelector("targets")));
             commandList.Add(_Command(Literal("spreadplayers"), Float2("center"), Float("spreadDistance"), Float("maxRange"), Literal("under"), Integer("maxHeight"), Boolean("respectTeams"), EntitiesSelector("targets")));
@@ -426,8 +466,8 @@ namespace MAP
             commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("color"), Choice(new string[] { "reset", "black", "dark_blue", "dark_green", "dark_aqua", "dark_red", "dark_purple", "gold", "gray", "dark_gray", "blue", "green", "aqua", "red", "light_purple", "yellow", "white" })));
             commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("friendlyFire"), Boolean("allowed")));
             commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("seeFriendlyInvisibles"), Boolean("allowed")));
-            commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("nametagVisibility"), Choice(new string[] { "never", "hideForOTherTeams", "hideForOwnTeam", "always" })));
-            commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("deathMessageVisibility"), Choice(new string[] { "never", "hideForOTherTeams", "hideForOwnTeam", "always" })));
+            commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("nametagVisibility"), Choice(new string[] { "never", "hideForOtherTeams", "hideForOwnTeam", "always" })));
+            commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("deathMessageVisibility"), Choice(new string[] { "never", "hideForOtherTeams", "hideForOwnTeam", "always" })));
             commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("collisionRule"), Choice(new string[] { "never", "pushOtherTeams", "pushOwnTeam", "always" })));
             commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("prefix"), JsonText("prefix")));
             commandList.Add(_Command(Literal("team"), Literal("modify"), FromLists("team", true, new string[] { DynamicList.TEAM_NAMES }), Literal("suffix"), JsonText("suffix")));

@@ -13,14 +13,14 @@ namespace MAP.Tests
             var file = new File(EditorData.WriteFile(
                 "effect give @a minecraft:speed 30 1",
                 "effect give @a minecraft:flying 30",
-                "gamemode creative",
+                "gamemode hardcore",
                 "execute as @a run say hi",
                 "execute as @a at @s positioned ~ ~1 ~ run say hi"));
 
             Assert.Equal(5, file.LinesAmount);
             Assert.Equal(-1, file.InvalidAtIndex(0));
             Assert.Equal("effect give @a ".Length, file.InvalidAtIndex(1));
-            Assert.Equal("gamemode creative".Length, file.InvalidAtIndex(2));
+            Assert.Equal("gamemode ".Length, file.InvalidAtIndex(2));
             Assert.Equal(-1, file.InvalidAtIndex(3));
             Assert.Equal(-1, file.InvalidAtIndex(4));
         }
@@ -57,6 +57,33 @@ namespace MAP.Tests
             Assert.Contains("run", CommandStructure.GetSuggestions("execute as @a "));
             // The optional criterion reads the dynamic CRITERIA list, which starts empty.
             Assert.Empty(CommandStructure.GetSuggestions("advancement grant @p only story/root "));
+        }
+
+        [Fact]
+        public void CommonCommandsTheGameAcceptsOpenValid()
+        {
+            string[] commands =
+            {
+                "fill ~ ~ ~ ~5 ~5 ~5 minecraft:air",
+                "setblock 0 64 0 minecraft:obsidian",
+                "schedule function ns:tick 20t",
+                "team modify red deathMessageVisibility hideForOtherTeams",
+                "loot give @p mine ~ ~-1 ~ mainhand",
+                "data modify block ~ ~-1 ~ Items append from entity @s SelectedItem",
+                "data modify entity @s Motion set from storage ns:store motion",
+                "data modify storage ns:store list insert 0 value {a:1b}",
+                "kill",
+                "gamemode creative",
+                "spawnpoint",
+                "spectate",
+                "difficulty",
+                "forceload query",
+                "bossbar set ns:bar players",
+                "loot spawn ~ ~ ~ fish minecraft:gameplay/fishing ~ ~ ~",
+            };
+
+            Assert.All(commands, command => Assert.Equal(-1, CommandStructure.CommandIsInvalidAtIndex(command)));
+            Assert.Equal("fill ~ ~ ~ ~5 ~5 ~5 minecraft:air ".Length, CommandStructure.CommandIsInvalidAtIndex("fill ~ ~ ~ ~5 ~5 ~5 minecraft:air notamode"));
         }
     }
 }
