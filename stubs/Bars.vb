@@ -1,5 +1,6 @@
 ' Stand-in for the DevExpress WPF UI library's bars and ribbon, which no registry here serves: plain WPF
 ' elements that hold what is set on them and the children they are given, and raise the events MAP handles.
+Imports System.Collections
 Imports System.Collections.Generic
 Imports System.Windows
 Imports System.Windows.Controls
@@ -67,11 +68,73 @@ Namespace DevExpress.Xpf.Bars
         Inherits BarItemLink
     End Class
 
+    Public Enum GalleryItemCheckMode
+        None
+        [Single]
+    End Enum
+
     Public Class Gallery
+        Inherits DependencyObject
+        Public Shared ReadOnly GroupsSourceProperty As DependencyProperty = DependencyProperty.Register("GroupsSource", GetType(IEnumerable), GetType(Gallery))
+        Public Property GroupsSource As IEnumerable
+            Get
+                Return CType(GetValue(GroupsSourceProperty), IEnumerable)
+            End Get
+            Set(value As IEnumerable)
+                SetValue(GroupsSourceProperty, value)
+            End Set
+        End Property
+        Public Property GroupTemplate As DataTemplate
+        Public Property ItemCheckMode As GalleryItemCheckMode
         Public Property AllowHoverImages As Boolean
         Public Property IsItemCaptionVisible As Boolean
         Public Property ItemGlyphLocation As Dock
         Public Property IsGroupCaptionVisible As DevExpress.Utils.DefaultBoolean
+    End Class
+
+    Public Class GalleryItemGroup
+        Inherits DependencyObject
+        Public Shared ReadOnly CaptionProperty As DependencyProperty = DependencyProperty.Register("Caption", GetType(Object), GetType(GalleryItemGroup))
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = DependencyProperty.Register("ItemsSource", GetType(IEnumerable), GetType(GalleryItemGroup))
+        Public Property Caption As Object
+            Get
+                Return GetValue(CaptionProperty)
+            End Get
+            Set(value As Object)
+                SetValue(CaptionProperty, value)
+            End Set
+        End Property
+        Public Property ItemsSource As IEnumerable
+            Get
+                Return CType(GetValue(ItemsSourceProperty), IEnumerable)
+            End Get
+            Set(value As IEnumerable)
+                SetValue(ItemsSourceProperty, value)
+            End Set
+        End Property
+        Public Property ItemTemplate As DataTemplate
+    End Class
+
+    Public Class GalleryItem
+        Inherits DependencyObject
+        Public Shared ReadOnly CaptionProperty As DependencyProperty = DependencyProperty.Register("Caption", GetType(Object), GetType(GalleryItem))
+        Public Shared ReadOnly IsCheckedProperty As DependencyProperty = DependencyProperty.Register("IsChecked", GetType(Boolean), GetType(GalleryItem))
+        Public Property Caption As Object
+            Get
+                Return GetValue(CaptionProperty)
+            End Get
+            Set(value As Object)
+                SetValue(CaptionProperty, value)
+            End Set
+        End Property
+        Public Property IsChecked As Boolean
+            Get
+                Return CBool(GetValue(IsCheckedProperty))
+            End Get
+            Set(value As Boolean)
+                SetValue(IsCheckedProperty, value)
+            End Set
+        End Property
     End Class
 
     Public Class DropDownGallery
@@ -113,6 +176,7 @@ Namespace DevExpress.Xpf.Ribbon
 
     Public Class RibbonGalleryBarItem
         Inherits DevExpress.Xpf.Bars.BarItem
+        Public Property Gallery As DevExpress.Xpf.Bars.Gallery
         Public Event DropDownGalleryInit As DevExpress.Xpf.Bars.DropDownGalleryEventHandler
     End Class
 

@@ -67,7 +67,42 @@ Namespace DevExpress.Xpf.Map
 
     Public Class VectorLayer
         Inherits FrameworkElement
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = DependencyProperty.Register("SelectedItem", GetType(Object), GetType(VectorLayer))
         Public ReadOnly Property Items As New List(Of Object)
+        Public Property Data As ListSourceDataAdapter
+        Public Property SelectedItem As Object
+            Get
+                Return GetValue(SelectedItemProperty)
+            End Get
+            Set(value As Object)
+                SetValue(SelectedItemProperty, value)
+            End Set
+        End Property
+    End Class
+
+    Public Class MapItemMappingInfo
+        Public Property Latitude As String
+        Public Property Longitude As String
+    End Class
+
+    Public Class MapCustomElementSettings
+        Public Property ContentTemplate As DataTemplate
+    End Class
+
+    ''' <summary>Holds the list that the layer's items would be made from; the stand-in makes none.</summary>
+    Public Class ListSourceDataAdapter
+        Inherits DependencyObject
+        Public Shared ReadOnly DataSourceProperty As DependencyProperty = DependencyProperty.Register("DataSource", GetType(Object), GetType(ListSourceDataAdapter))
+        Public Property DataSource As Object
+            Get
+                Return GetValue(DataSourceProperty)
+            End Get
+            Set(value As Object)
+                SetValue(DataSourceProperty, value)
+            End Set
+        End Property
+        Public Property Mappings As MapItemMappingInfo
+        Public Property ItemSettings As MapCustomElementSettings
     End Class
 
     Public Class StrokeStyle
