@@ -34,6 +34,15 @@ namespace MAP.Tests
         }
 
         [Fact]
+        public void AConditionMayEndAnExecuteCommand()
+        {
+            Assert.Equal(-1, CommandStructure.CommandIsInvalidAtIndex("execute if entity @e[type=minecraft:zombie]"));
+            Assert.Equal(-1, CommandStructure.CommandIsInvalidAtIndex("execute unless data entity @s SelectedItem"));
+            Assert.Equal(-1, CommandStructure.CommandIsInvalidAtIndex("execute store result score #count kills if entity @e[type=minecraft:zombie]"));
+            Assert.Equal("execute if entity @e ".Length, CommandStructure.CommandIsInvalidAtIndex("execute if entity @e notacommand"));
+        }
+
+        [Fact]
         public void SavingWritesTheEditedLinesBack()
         {
             string path = EditorData.WriteFile("say one", "say two");
