@@ -199,9 +199,9 @@ namespace MAP
 
         private void CommitSuggestionToFile(string suggestion)
         {
-            int wordStart = Math.Max(0, file.GetLine(caretLine).LastIndexOf(' ', caretChar - 1) + 1);
-            int wordEnd = file.GetLine(caretLine).IndexOf(' ', caretChar) + 1;
-            if (wordEnd == 0 || wordEnd > file.GetLine(caretLine).Length)
+            int wordStart = Math.Max(0, file.GetLine(caretLine).Substring(0, caretChar).LastIndexOf(' ') + 1);
+            int wordEnd = file.GetLine(caretLine).IndexOf(' ', caretChar);
+            if (wordEnd == -1)
             {
                 wordEnd = file.GetLine(caretLine).Length;
             }
@@ -231,6 +231,11 @@ namespace MAP
             string[] droppedFiles = (string[])e.Data.GetData(DataFormats.FileDrop, true);
             if (droppedFiles.Length == 1 && droppedFiles[0].EndsWith(".mcfunction"))
             {
+                if (file.Modified && MessageBox.Show("Save the changes to the open file first?", "M.A.P. Info", MessageBoxButtons.YesNo) == DialogResult.Yes && !file.SaveToDisk())
+                {
+                    MessageBox.Show("File NOT saved", "M.A.P. Error");
+                    return;
+                }
                 file = new File(droppedFiles[0]);
                 topmostVisibelLineIndex = 0;
                 caretLine = caretChar = caretChangedChar = caretSelectionStartLine = caretSelectionStartChar = 0;
@@ -323,9 +328,9 @@ namespace MAP
 
         private void Mousewheel(int mouseX, int mouseY, int scrollDelta)
         {
-            if (suggestions.Length != 0 && suggestionsBoxRect.Contains(mouseX, mouseY))
+            if (suggestionsVisible && suggestions.Length != 0 && suggestionsBoxRect.Contains(mouseX, mouseY))
             {
-                suggestionSelectionIndex = (suggestionSelectionIndex - scrollDelta + suggestions.Length) % suggestions.Length;
+                suggestionSelectionIndex = ((suggestionSelectionIndex - scrollDelta) % suggestions.Length + suggestions.Length) % suggestions.Length;
                 UpdateSuggestionBoxTopIndex();
                 Invalidate(suggestionsBoxRect);
                 return;
@@ -794,8 +799,8 @@ namespace MAP
         {
             if (m.Msg == WM_MOUSEWHEEL || m.Msg == WM_MOUSEHWHEEL)
             {
-                byte[] wParam = BitConverter.GetBytes(m.WParam.ToInt32());
-                byte[] lParam = BitConverter.GetBytes(m.LParam.ToInt32());
+                byte[] wParam = BitConverter.GetBytes(unchecked((int)m.WParam.ToInt64()));
+                byte[] lParam = BitConverter.GetBytes(unchecked((int)m.LParam.ToInt64()));
                 short wheelDelta = BitConverter.ToInt16(wParam, 2);
                 short screenX = BitConverter.ToInt16(lParam, 0);
                 short screenY = BitConverter.ToInt16(lParam, 2);

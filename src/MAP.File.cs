@@ -28,6 +28,7 @@ namespace MAP
             try
             {
                 System.IO.File.WriteAllLines(filePath, content);
+                Modified = false;
                 return true;
             }
             catch
@@ -38,6 +39,8 @@ namespace MAP
 
         public int LinesAmount => content.Count;
 
+        public bool Modified { get; private set; }
+
         public string GetLine(int lineNumber) 
         {
             return content[lineNumber];
@@ -46,16 +49,19 @@ namespace MAP
         public void UpdateLine(int lineNumber, Func<string, string> function) 
         {
             content[lineNumber] = function(content[lineNumber]);
+            Modified = true;
             invalidAtIndex[lineNumber] = CommandStructure.CommandIsInvalidAtIndex(content[lineNumber]);
         }
         public void InsertLine(int lineNumber, string line)
         {
             content.Insert(lineNumber, line);
+            Modified = true;
             invalidAtIndex.Insert(lineNumber, CommandStructure.CommandIsInvalidAtIndex(line));
         }
         public void RemoveLine(int lineNumber)
         {
             content.RemoveAt(lineNumber);
+            Modified = true;
             invalidAtIndex.RemoveAt(lineNumber);
             if (content.Count == 0) InsertLine(0, string.Empty);
         }

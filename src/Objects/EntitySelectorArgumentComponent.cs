@@ -78,14 +78,15 @@ namespace MAP.Objects
             }
 
             // UUID entity selector, only character validations for '-'. But also limit the UUID to 8 4 4 4 12 positions (for legibility sake).
-            Regex uuidRegex = new Regex("([a-f0-9]{8})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{12})");
-            if (uuidRegex.IsMatch(input)) // Since UUIDs logic always starts at the first index string ([0]), this should be reliable enough.
+            Regex uuidRegex = new Regex("^([a-f0-9]{8})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{12})$");
+            if (uuidRegex.IsMatch(selector)) // The UUID is the whole first word of the input.
             {
-                charactersValidated = input.Length;
+                charactersValidated = selector.Length;
                 return true;
             }
+            // Any other word is a player name, which never starts with '@'.
             charactersValidated = selector.Length;
-            return charactersValidated != 0;
+            return charactersValidated != 0 && !selector.StartsWith("@");
         }
     }
 }

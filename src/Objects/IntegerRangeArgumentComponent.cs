@@ -29,7 +29,7 @@ namespace MAP.Objects
             string rightInput = input.Substring(indexOfBorders + 2, input.Length - (indexOfBorders + 2));
             bool isLeftInteger = int.TryParse(leftInput, out int fromValue);
             bool isRightInteger = int.TryParse(rightInput, out int toValue);
-            bool isValid = (leftInput.Equals(string.Empty) || isLeftInteger) && (rightInput.Equals(string.Empty) || isRightInteger) && (!isLeftInteger || !isRightInteger || fromValue < toValue);
+            bool isValid = (leftInput.Equals(string.Empty) || isLeftInteger) && (rightInput.Equals(string.Empty) || isRightInteger) && (!isLeftInteger || !isRightInteger || fromValue <= toValue);
             if (isValid)
             {
                 charactersValidated = input.Length;

@@ -15,11 +15,11 @@ namespace MAP.Objects
         {
             if (input.StartsWith("["))
             {
-                charactersValidated = input.IndexOf("]", 1) + 1;
+                charactersValidated = IndexOfClosingBracket(input) + 1;
             }
             else if (input.StartsWith("{"))
             {
-                charactersValidated = input.IndexOf("}", 1) + 1;
+                charactersValidated = IndexOfClosingBracket(input) + 1;
             }
             else
             {

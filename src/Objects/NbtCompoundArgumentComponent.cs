@@ -15,7 +15,7 @@ namespace MAP.Objects
         {
             if (input.StartsWith("{"))
             {
-                charactersValidated = input.IndexOf("}", 1) + 1;
+                charactersValidated = IndexOfClosingBracket(input) + 1;
             }
             else
             {

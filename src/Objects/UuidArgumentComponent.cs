@@ -15,7 +15,7 @@ namespace MAP.Objects
         {
             input = input.IndexOf(' ') == -1 ? input : input.Substring(0, input.IndexOf(' '));
 
-            var regex = new Regex("([a-f0-9]{8})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{12})");
+            var regex = new Regex("^([a-f0-9]{8})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{4})(-)([a-f0-9]{12})$");
 
             bool Valid = regex.IsMatch(input);
             charactersValidated = Valid ? input.Length : 0;

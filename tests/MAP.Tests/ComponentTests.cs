@@ -49,6 +49,7 @@ namespace MAP.Tests
             Assert.Equal(4, Taken(range, "1..5"));
             Assert.Equal(3, Taken(range, "..5 rest"));
             Assert.Equal(3, Taken(range, "3.."));
+            Assert.Equal(4, Taken(range, "5..5"));
             Assert.Equal(-1, Taken(range, "5..1"));
             Assert.Equal(-1, Taken(range, "a..b"));
         }
@@ -60,8 +61,11 @@ namespace MAP.Tests
             Assert.Equal(4, Taken(new StringArgumentComponent("s"), "word rest"));
             Assert.Equal(12, Taken(new JsonTextArgumentComponent("j"), "{\"text\":\"x\"} rest"));
             Assert.Equal(7, Taken(new JsonTextArgumentComponent("j"), "[\"a\",1] rest"));
+            Assert.Equal(35, Taken(new JsonTextArgumentComponent("j"), "{\"text\":\"a\",\"extra\":[{\"text\":\"b\"}]} rest"));
+            Assert.Equal(11, Taken(new JsonTextArgumentComponent("j"), "[[\"a\"],\"b\"] rest"));
             Assert.Equal(-1, Taken(new JsonTextArgumentComponent("j"), "plain"));
             Assert.Equal(5, Taken(new NbtCompoundArgumentComponent("n"), "{a:1} rest"));
+            Assert.Equal(13, Taken(new NbtCompoundArgumentComponent("n"), "{a:{b:1},c:2} rest"));
             Assert.Equal(-1, Taken(new NbtCompoundArgumentComponent("n"), "a:1"));
             Assert.Equal(36, Taken(new UuidArgumentComponent("u"), "dd12be42-52a9-4a91-a8a1-11c01849e498"));
             Assert.Equal(-1, Taken(new UuidArgumentComponent("u"), "not-a-uuid"));
@@ -74,7 +78,10 @@ namespace MAP.Tests
             Assert.Equal(17, Taken(new EntitySelectorArgumentComponent("t", true, false), "@e[type=cow, x=1] rest"));
             Assert.Equal(11, Taken(new EntitySelectorArgumentComponent("t", false, false), "@e[limit=1]"));
             Assert.Equal(24, Taken(new EntitySelectorArgumentComponent("t", false, true), "@e[limit=1, type=player] rest"));
-            Assert.Equal(36, Taken(new EntitySelectorArgumentComponent("t", false, true), "dd12be42-52a9-4a91-a8a1-11c01849e498"));
+            Assert.Equal(36, Taken(new EntitySelectorArgumentComponent("t", false, true), "dd12be42-52a9-4a91-a8a1-11c01849e498 ~ ~ ~"));
+            Assert.Equal(5, Taken(new EntitySelectorArgumentComponent("t", false, true), "Steve rest"));
+            Assert.Equal(-1, Taken(new EntitySelectorArgumentComponent("t", false, false), "@e rest"));
+            Assert.Equal(-1, Taken(new EntitySelectorArgumentComponent("t", false, false), "@e[type=cow] rest"));
         }
 
         [Fact]

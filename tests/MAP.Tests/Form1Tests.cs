@@ -106,6 +106,16 @@ namespace MAP.Tests
         }
 
         [Fact]
+        public void ASuggestionCommittedAtTheLineStartReplacesTheFirstWord()
+        {
+            Open(EditorData.WriteFile("sa hi"));
+            Press(Keys.Space | Keys.Control);
+            Press(Keys.Tab);
+
+            Assert.Equal(new[] { "say hi" }, Lines());
+        }
+
+        [Fact]
         public void ADroppedShorterFileIsEditedFromItsStart()
         {
             Press(Keys.Down);
