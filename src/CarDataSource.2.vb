@@ -321,6 +321,8 @@ Public Class Track
                Me._IsSelected = Value
             Dim e As New PropertyChangedEventArgs("IsSelected")
             RaiseEvent PropertyChanged(Me, e)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("IsSelectedVisibility"))
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("IsNotSelectedVisibility"))
           End Set
      End Property
      

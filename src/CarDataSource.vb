@@ -87,7 +87,7 @@ Public Class CarDataSource
             Return Nothing
         End Get
         Set(ByVal value As TrajectoryPart)
-            SelectedTrack.Trajectory.SelectedTrajectoryPart = value
+            If SelectedTrack IsNot Nothing AndAlso SelectedTrack.Trajectory IsNot Nothing Then SelectedTrack.Trajectory.SelectedTrajectoryPart = value
             RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs("SelectedTrajectoryItem"))
         End Set
     End Property
@@ -308,7 +308,7 @@ Public Class CarDataSource
 
                     'Начинаем выгружать в трек точки из базы
                     Using cmdLocation = New OleDbCommand(String.Format("select * from location_list where agent_number={0} order by location_list_number", NewTrack.AgentId), con)
-                        Dim rdrLocation = cmdLocation.ExecuteReader(CommandBehavior.Default)
+                        Using rdrLocation = cmdLocation.ExecuteReader(CommandBehavior.Default)
                         While rdrLocation.Read
                             Dim NewPoint = New CarPoint(NewTrack)
                             NewPoint.Address = ""
@@ -321,6 +321,7 @@ Public Class CarDataSource
                             NewPoint.Provider = ToStr(rdrLocation("provider"))
                             NewTrack.AddNewPoint(NewPoint)
                         End While
+                        End Using
                     End Using
                     DemoData.Add(NewTrack)
                 End While
@@ -539,7 +540,7 @@ Public Class CarDataSource
                     'Начинаем выгружать в трек точки из базы
 
                     Using cmdLocation = New OleDbCommand(String.Format(QueryTextLocationList, NewTrack.AgentId, DateTime1, DateTime2, Accuracy), con)
-                        Dim rdrLocation = cmdLocation.ExecuteReader(CommandBehavior.Default)
+                        Using rdrLocation = cmdLocation.ExecuteReader(CommandBehavior.Default)
 
                         While rdrLocation.Read
                             Dim NewPoint = New CarPoint(NewTrack)
@@ -552,6 +553,7 @@ Public Class CarDataSource
                             NewPoint.Provider = ToStr(rdrLocation("provider"))
                             NewTrack.AddNewPoint(NewPoint)
                         End While
+                        End Using
                     End Using
                     DemoData.Add(NewTrack)
                 End While
@@ -567,8 +569,7 @@ Public Class CarDataSource
     End Sub
 
     ''' <summary>
-    ''' The connection is returned already open, and the caller owns it and must dispose it. Both
-    ''' callers use Using.
+    ''' The connection is returned already open, and the caller owns it and must dispose it.
     ''' </summary>
     Public Shared Function ConnectToTCUDatabase(ConnectionString As String) As OleDbConnection
         Dim con As New OleDbConnection

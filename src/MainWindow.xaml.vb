@@ -74,11 +74,11 @@ Partial Public Class MainWindow
             ' connection dialog is offered once and the connection is retried.
             If value <> CarDataSource.ExecutionModeEnum.Demo Then
                 Try
-                    CarDataSource.ConnectToTCUDatabase(My.Settings.ConnectionString)
+                    CarDataSource.ConnectToTCUDatabase(My.Settings.ConnectionString).Dispose()
                 Catch ex As Exception
                     Try
                         EstablishConnection()
-                        CarDataSource.ConnectToTCUDatabase(My.Settings.ConnectionString)
+                        CarDataSource.ConnectToTCUDatabase(My.Settings.ConnectionString).Dispose()
 
                     Catch ex1 As Exception
                         ' Falling back to Demo re-enters this setter, which needs no database. If
@@ -400,15 +400,17 @@ Partial Public Class MainWindow
     ''' The setting is saved only when the dialog was accepted and the connection opened.
     ''' </summary>
     Private Sub EstablishConnection()
-        Dim resultConnection As OleDbConnection = OpenConnectionDialog(My.Settings.ConnectionString)
+        Dim ConnectionString As String = My.Settings.ConnectionString
+        Using resultConnection As OleDbConnection = OpenConnectionDialog(ConnectionString)
         If Not resultConnection Is Nothing AndAlso resultConnection.State = ConnectionState.Open Then
-            My.Settings.ConnectionString = resultConnection.ConnectionString
+            My.Settings.ConnectionString = ConnectionString
             My.Settings.Save()
 
         End If
+        End Using
     End Sub
 
-    Function OpenConnectionDialog(ConnectionString As String) As OleDbConnection
+    Function OpenConnectionDialog(ByRef ConnectionString As String) As OleDbConnection
         Dim DataLinks = New MSDASC.DataLinks
         Dim connection = New ADODB.Connection
         connection.ConnectionString = ConnectionString
@@ -417,8 +419,11 @@ Partial Public Class MainWindow
         If Not DataLinks.PromptEdit(connection) Then
             Return Nothing
         End If
+        ' The dialog's string is handed back as it was given: once open, the connection's own
+        ' string holds no password unless Persist Security Info is set.
+        ConnectionString = connection.ConnectionString
         Dim result = New OleDbConnection
-        result.ConnectionString = connection.ConnectionString
+        result.ConnectionString = ConnectionString
         result.Open()
         Return result
     End Function

@@ -71,9 +71,13 @@ Public Class TrackTests
         Assert.True(first.IsSelected)
         Assert.False(second.IsSelected)
 
+        Dim changed As New List(Of String)
+        AddHandler second.PropertyChanged, Sub(sender, e) changed.Add(e.PropertyName)
         source.SelectedTrack = second
         Assert.False(first.IsSelected)
         Assert.True(second.IsSelected)
+        Assert.Contains("IsSelectedVisibility", changed)
+        Assert.Contains("IsNotSelectedVisibility", changed)
 
         ' Only the selected track's new parts reach SelectedTrajectory.
         Dim origin As New GeoPoint(47, 29)
@@ -83,5 +87,10 @@ Public Class TrackTests
         second.AddNewPoint(PointAt(second, CarDataSource.FindPointAtDistanceFrom(origin, 90, 100), 10))
         Assert.Single(source.SelectedTrajectory)
         Assert.Same(second.Trajectory.LastTrajectoryPart, source.SelectedTrajectory(0))
+
+        ' The map's layer writes its selection back even while no track is selected.
+        source.SelectedTrack = Nothing
+        source.SelectedTrajectoryItem = Nothing
+        Assert.Null(source.SelectedTrajectoryItem)
     End Sub
 End Class
