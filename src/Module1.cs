@@ -44,7 +44,7 @@ internal unsafe partial class Module1
                 }
                 break;
             case 17: // VT_UI1
-                *result = *(short*)data;
+                *result = *data;
                 converted = true;
                 break;
         }

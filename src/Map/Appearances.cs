@@ -61,12 +61,13 @@ namespace Map {
                 return MathF.Abs(値 - 別インスタンス.値) < 0.00001F;
             }
             public override bool Equals(object? オブジェクト) { return オブジェクト is 立体属性 別名 && Equals(別名); }
-            public override int GetHashCode() { return 値.GetHashCode(); }
+            // Values within the tolerance are equal, and that is not transitive: only one hash for all keeps Equals and GetHashCode agreed.
+            public override int GetHashCode() { return 0; }
         }
         public string 立体背景色 { get; set; } = "#000000";
         public bool Equals(Appearances? 別インスタンス) {
             if (別インスタンス == null) { return false; }
-            if (this == 別インスタンス) { return true; }
+            if (ReferenceEquals(this, 別インスタンス)) { return true; }
             foreach (var 内容 in typeof(Appearances).GetProperties()) {
                 if (Attribute.IsDefined(内容, typeof(EqualityKeyAttribute))) {
                     var m1 = 内容.GetValue(this);
