@@ -63,12 +63,12 @@ namespace MAP.Objects
                     if (indexOfBracket != -1)
                     {
                         charactersValidated = indexOfBracket + 1;
-                        // The strings after the first "[" char until the first "]" char are valid if the selector allows multiple entities
-                        // OR the selector string contains "limit=1".
-                        if (allowMultiple || input.Substring(0, indexOfBracket).Replace(" ", string.Empty).Contains("limit=1"))
+                        // The strings after the first "[" char until the first "]" char are valid if the selector allows multiple entities,
+                        // is valid by itself OR the selector string contains "limit=1".
+                        if (allowMultiple || validSelectors.Contains(input.Substring(0, 2)) || input.Substring(0, indexOfBracket).Replace(" ", string.Empty).Contains("limit=1"))
                         {
                             // This checks for "@e" the other selectors if valid without this check.
-                            if (!onlyPlayerType || input.Substring(0, indexOfBracket).Replace(" ", string.Empty).Contains("type=player"))
+                            if (!onlyPlayerType || input.Substring(0, 2) != "@e" || input.Substring(0, indexOfBracket).Replace(" ", string.Empty).Contains("type=player"))
                             {
                                 return true;
                             }

@@ -82,6 +82,8 @@ namespace MAP.Tests
             Assert.Equal(5, Taken(new EntitySelectorArgumentComponent("t", false, true), "Steve rest"));
             Assert.Equal(-1, Taken(new EntitySelectorArgumentComponent("t", false, false), "@e rest"));
             Assert.Equal(-1, Taken(new EntitySelectorArgumentComponent("t", false, false), "@e[type=cow] rest"));
+            Assert.Equal(11, Taken(new EntitySelectorArgumentComponent("t", true, true), "@a[tag=vip] rest"));
+            Assert.Equal(9, Taken(new EntitySelectorArgumentComponent("t", false, false), "@s[tag=x] rest"));
         }
 
         [Fact]
