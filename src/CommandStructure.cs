@@ -149,17 +149,17 @@ namespace MAP
             var suggestions = commands.Select(componentList =>
             {
                 int IndexValid;
-                return new Tuple<string[], int>(componentList.GetSuggestions(partialCommand, out IndexValid), IndexValid); ;
+                return new Tuple<string[], int>(componentList.GetSuggestions(partialCommand, out IndexValid), IndexValid);
             }).ToList();
 
             var maxIndex = suggestions.Max(tuple => tuple.Item2);
 
-            var arr = suggestions.Where(tuple => tuple.Item2 == maxIndex).SelectMany(tuple => tuple.Item1).Distinct().OrderBy(suggestion => suggestion).ToArray();
-            var arr2 = arr.Where(suggestion => suggestion.Contains(partialCommand.Substring(maxIndex))).OrderBy(suggestion => suggestion).ToArray();
-            if (!arr2.Any())
-                return arr;
+            var furthestSuggestions = suggestions.Where(tuple => tuple.Item2 == maxIndex).SelectMany(tuple => tuple.Item1).Distinct().OrderBy(suggestion => suggestion).ToArray();
+            var matchingSuggestions = furthestSuggestions.Where(suggestion => suggestion.Contains(partialCommand.Substring(maxIndex))).OrderBy(suggestion => suggestion).ToArray();
+            if (!matchingSuggestions.Any())
+                return furthestSuggestions;
             else
-                return arr2;
+                return matchingSuggestions;
         }
 
         /// <summary>

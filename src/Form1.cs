@@ -29,8 +29,8 @@ namespace MAP
         private Rectangle oldLineWithCaretRect;
         private IContainer components;
 
-        private readonly int MAGIC_1 = 1;
-        private readonly int MAGIC_3 = 3;
+        private readonly int textTopOffset = 1;
+        private readonly int selectionLeftOffset = 3;
         private readonly int suggestionBoxSize = 10;
         private int suggestionBoxBorder = 2;
         private string[] suggestions = new string[0];
@@ -74,7 +74,7 @@ namespace MAP
         {
             get
             {
-                int top = 1 + (caretLine - topmostVisibelLineIndex) * charHeight;
+                int top = textTopOffset + (caretLine - topmostVisibelLineIndex) * charHeight;
                 return new Rectangle(0, top, Width, charHeight + 3);
             }
         }
@@ -83,7 +83,7 @@ namespace MAP
         {
             get
             {
-                int top = 1 + (caretLine - topmostVisibelLineIndex) * charHeight;
+                int top = textTopOffset + (caretLine - topmostVisibelLineIndex) * charHeight;
                 return new Rectangle(0, top, Width, Height - top);
             }
         }
@@ -93,7 +93,7 @@ namespace MAP
             get
             {
                 int left = lineNumberWidth + 2 + caretChar * charWidth;
-                int top = 1 + (caretLine - topmostVisibelLineIndex) * charHeight;
+                int top = textTopOffset + (caretLine - topmostVisibelLineIndex) * charHeight;
                 return new Rectangle(left, top, 2, charHeight);
             }
         }
@@ -735,7 +735,7 @@ namespace MAP
                 for (int lineIndex = startLine; lineIndex <= endLine; lineIndex++)
                 {
                     int lineEnd = lineIndex == endLine ? endChar : file.GetLine(lineIndex).Length;
-                    graphics.FillRectangle(Brush.TEXT_SELECTION_BACKGROUND, lineNumberWidth + MAGIC_3 + startChar * charWidth, (lineIndex - topmostVisibelLineIndex) * charHeight + MAGIC_1, (lineEnd - startChar) * charWidth, charHeight);
+                    graphics.FillRectangle(Brush.TEXT_SELECTION_BACKGROUND, lineNumberWidth + selectionLeftOffset + startChar * charWidth, (lineIndex - topmostVisibelLineIndex) * charHeight + textTopOffset, (lineEnd - startChar) * charWidth, charHeight);
                     startChar = 0;
                 }
             }

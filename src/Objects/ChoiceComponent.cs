@@ -12,7 +12,7 @@ namespace MAP.Objects
             Options = options;
         }
 
-        public override string DebugString => String.Join<String>("|", Options.ToArray<String>()) ?? "";
+        public override string DebugString => String.Join("|", Options);
 
         public override string[] GetSuggestions(string input)
         {

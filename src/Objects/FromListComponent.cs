@@ -15,7 +15,7 @@ namespace MAP.Objects
 
         public override string DebugString
         {
-            get { return "<" + Name + " (LIST " + string.Join(" | ",ListNames.ToArray()) + ")>"; }
+            get { return "<" + Name + " (LIST " + string.Join(" | ", ListNames) + ")>"; }
         }
 
         public override string[] GetSuggestions(string input)
