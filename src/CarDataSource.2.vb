@@ -23,15 +23,15 @@ Public Class CarTrajectory
                 Next
             End If
             If points.Count > 0 Then
-                Me.startPoint_Renamed = points(0)
+                Me._StartPoint = points(0)
             End If
         End If
     End Sub
 
-    Private startPoint_Renamed As CarPoint
+    Private _StartPoint As CarPoint
     Public ReadOnly Property StartPoint() As CarPoint
         Get
-            Return Me.startPoint_Renamed
+            Return Me._StartPoint
         End Get
     End Property
 
@@ -71,8 +71,7 @@ Public Class CarTrajectory
             End If
             ' PropertyChanged is raised before SelectedTrajectoryPartChanged, so the property
             ' already holds the new value for both.
-            Dim e As New PropertyChangedEventArgs("SelectedTrajectoryPart")
-            RaiseEvent PropertyChanged(Me, e)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("SelectedTrajectoryPart"))
 
             RaiseEvent SelectedTrajectoryPartChanged(Me, SelectedTrajectoryPart)
         End Set
@@ -90,7 +89,7 @@ Public Class CarTrajectory
     Public Sub AddPoint(ByVal point As CarPoint)
         If Me.TrajectoryPartList.Count <= 0 Then
             If Me.StartPoint Is Nothing Then
-                Me.startPoint_Renamed = point
+                Me._StartPoint = point
             Else
                 Dim newPart As New TrajectoryPart(projection, Me.StartPoint, point)
                 Me.TrajectoryPartList.Add(newPart)
@@ -173,11 +172,11 @@ End Class
 Public Class ReturnGeoTargetingFromOpenStreet
 
 
-    Private wClientBarcode As New Net.WebClient
+    Private webClient As New Net.WebClient
     Private _carPoint As CarPoint
     Public Sub New(ByVal carPoint As CarPoint)
         Me._carPoint = carPoint
-        AddHandler wClientBarcode.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+        AddHandler webClient.DownloadDataCompleted, AddressOf webClient_DownloadDataCompleted
     End Sub
 
     Public Sub WriteLocationInformationIntoCarPoint()
@@ -190,10 +189,10 @@ Public Class ReturnGeoTargetingFromOpenStreet
         Dim ResultUri As New Uri(String.Format("http://nominatim.openstreetmap.org/reverse?format=json&lat={0}&lon={1}", _carPoint.Latitude.ToString(ni), _carPoint.Longitude.ToString(ni)))
         ' Returns at once. The address is written later by the completion handler, so callers must
         ' not expect CarPoint.Address to be set when this returns.
-        wClientBarcode.DownloadDataAsync(ResultUri)
+        webClient.DownloadDataAsync(ResultUri)
     End Sub
 
-    Private Sub wClientBarcode_DownloadStringCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadDataCompletedEventArgs)
+    Private Sub webClient_DownloadDataCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadDataCompletedEventArgs)
         ' On a failed download Address is left as it was, so AddressProgressVisibility stays
         ' Visible for that point.
         If e.Error Is Nothing Then
@@ -207,7 +206,7 @@ Public Class ReturnGeoTargetingFromOpenStreet
             Finally
                 ' Detaches the handler once the response has been handled, so each instance serves
                 ' a single request.
-                RemoveHandler wClientBarcode.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+                RemoveHandler webClient.DownloadDataCompleted, AddressOf webClient_DownloadDataCompleted
             End Try
         End If
     End Sub
@@ -319,8 +318,7 @@ Public Class Track
           End Get
           Set
                Me._IsSelected = Value
-            Dim e As New PropertyChangedEventArgs("IsSelected")
-            RaiseEvent PropertyChanged(Me, e)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("IsSelected"))
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("IsSelectedVisibility"))
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("IsNotSelectedVisibility"))
           End Set
@@ -365,14 +363,10 @@ Public Class Track
                     RaiseEvent NewPointAdded(Me, NewPoint)
                     ' These names are raised only after both the list and the trajectory hold the
                     ' new point, so bindings read the updated distance and speeds.
-                    Dim e As New PropertyChangedEventArgs("DistanceFormated")
-                    RaiseEvent PropertyChanged(Me, e)
-                    Dim e01 As New PropertyChangedEventArgs("CurrentSpeedKmH")
-                    RaiseEvent PropertyChanged(Me, e01)
-                    Dim e02 As New PropertyChangedEventArgs("AverageSpeedKmH")
-                    RaiseEvent PropertyChanged(Me, e02)
-                    Dim q As New PropertyChangedEventArgs("LastPoint")
-                    RaiseEvent PropertyChanged(Me, q)
+                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("DistanceFormated"))
+                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CurrentSpeedKmH"))
+                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("AverageSpeedKmH"))
+                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("LastPoint"))
                 End If
             End If
       End Sub
@@ -589,10 +583,8 @@ Public Class CarPoint
             ' AddressProgressVisibility is derived from Address, so both names are raised
             ' together.
             Me._Address = Value
-            Dim e As New PropertyChangedEventArgs("Address")
-            RaiseEvent PropertyChanged(Me, e)
-            Dim e02 As New PropertyChangedEventArgs("AddressProgressVisibility")
-            RaiseEvent PropertyChanged(Me, e02)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Address"))
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("AddressProgressVisibility"))
         End Set
     End Property
 
@@ -659,22 +651,22 @@ End Class
 ''' Plain coordinate storage, in degrees as CurrentCourse treats them, with no change notification.
 ''' </summary>
 Public MustInherit Class InfoBase
-    Private privateLatitude As Double
+    Private _Latitude As Double
 	Public Property Latitude() As Double
 		Get
-			Return privateLatitude
+			Return _Latitude
 		End Get
 		Set(ByVal value As Double)
-			privateLatitude = value
+			_Latitude = value
 		End Set
 	End Property
-    Private privateLongitude As Double
+    Private _Longitude As Double
 	Public Property Longitude() As Double
 		Get
-			Return privateLongitude
+			Return _Longitude
 		End Get
 		Set(ByVal value As Double)
-			privateLongitude = value
+			_Longitude = value
 		End Set
 	End Property
 End Class

@@ -460,11 +460,10 @@ Public Class CarDataSource
                 System.Threading.Thread.CurrentThread.CurrentCulture = CP
                 LastPlacesSQL = String.Format(My.Resources.SQLQueries.LastPlacesMsAccess, DateTimeString, Accuracy)
             End If
-            Dim cmp = New OleDbCommand(LastPlacesSQL, con)
-            Using cmp
+            Using cmd As New OleDbCommand(LastPlacesSQL, con)
                 ' The timeout is in seconds, i.e. ten minutes.
-                cmp.CommandTimeout = 600
-                Dim rdr = cmp.ExecuteReader(CommandBehavior.Default)
+                cmd.CommandTimeout = 600
+                Dim rdr = cmd.ExecuteReader(CommandBehavior.Default)
 
                 While rdr.Read
 

@@ -9,7 +9,6 @@ Namespace MAP
         ''' the RGB constructor.
         ''' </summary>
         Public Shared Function HSLtoRGB(ByVal h As Double, ByVal s As Double, ByVal l As Double) As RGB
-            Dim fR As Double, fG As Double, fB As Double
             Dim q As Double, p As Double, hk As Double
             Dim tC As Double(), i As Integer
             Dim color As RGB

@@ -517,7 +517,7 @@ Partial Public Class MainWindow
     End Sub
 
 #Region "Themes list"
-    Private themesCollection_Renamed As ICollectionView
+    Private _ThemesCollection As ICollectionView
     ''' <summary>
     ''' The view is built on first access. Themes are grouped and sorted by category descending, and
     ''' the current theme is marked by a case-insensitive name match.
@@ -534,19 +534,19 @@ Partial Public Class MainWindow
 
     Public ReadOnly Property ThemesCollection() As ICollectionView
         Get
-            If themesCollection_Renamed Is Nothing Then
-                themesCollection_Renamed = CreateThemesCollectionView()
+            If _ThemesCollection Is Nothing Then
+                _ThemesCollection = CreateThemesCollectionView()
             End If
-            Return themesCollection_Renamed
+            Return _ThemesCollection
         End Get
     End Property
 
     Private Sub gTheme_DropDownGalleryInit(sender As Object, e As DropDownGalleryEventArgs)
-        Dim gallery_Renamed As DevExpress.Xpf.Bars.Gallery = e.DropDownGallery.Gallery
-        gallery_Renamed.AllowHoverImages = False
-        gallery_Renamed.IsItemCaptionVisible = True
-        gallery_Renamed.ItemGlyphLocation = System.Windows.Controls.Dock.Top
-        gallery_Renamed.IsGroupCaptionVisible = DevExpress.Utils.DefaultBoolean.True
+        Dim gallery As DevExpress.Xpf.Bars.Gallery = e.DropDownGallery.Gallery
+        gallery.AllowHoverImages = False
+        gallery.IsItemCaptionVisible = True
+        gallery.ItemGlyphLocation = System.Windows.Controls.Dock.Top
+        gallery.IsGroupCaptionVisible = DevExpress.Utils.DefaultBoolean.True
     End Sub
 #End Region
 

@@ -4,7 +4,7 @@ Namespace MAP
 Public Class ThemeViewModel
     Inherits BindableBase
 
-    Private isSelected_Renamed As Boolean
+    Private _IsSelected As Boolean
     Public Sub New(ByVal _theme As Theme)
         ' Rejected here because selecting the entry later reads Theme.Name.
         If _theme Is Nothing Then
@@ -26,12 +26,12 @@ Public Class ThemeViewModel
 
     Public Property IsSelected() As Boolean
         Get
-            Return isSelected_Renamed
+            Return _IsSelected
         End Get
         Set(value As Boolean)
             ' The callback runs only on an actual change, so repeating True does not reapply the
             ' theme.
-            SetProperty(Of Boolean)(isSelected_Renamed, value, "IsSelected", New Action(AddressOf OnIsSelectedChanged))
+            SetProperty(Of Boolean)(_IsSelected, value, "IsSelected", New Action(AddressOf OnIsSelectedChanged))
         End Set
     End Property
 

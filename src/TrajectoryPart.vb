@@ -26,12 +26,12 @@ Namespace MAP
             Me.distanceField = Math.Sqrt(kilometersSize.Width * kilometersSize.Width + kilometersSize.Height * kilometersSize.Height) * 1000
             ' When both points share a device time this is 0, and the double division below then
             ' gives infinity or NaN rather than an exception.
-            Me.flightTimeField = CDbl((endPoint.DeviceTime - startPoint.DeviceTime).TotalSeconds)
+            Me.flightTimeField = (endPoint.DeviceTime - startPoint.DeviceTime).TotalSeconds
             Me.speedField = Me.distanceField / Me.flightTimeField
             ' Atan2 takes the east offset first and the north offset second, so 0 is north, 90 is
             ' east and -90 is west. The result is in -180..180 and is computed on raw degrees, not
             ' kilometres.
-            Me.courseField = Math.Atan2(CDbl((endPoint.Longitude - startPoint.Longitude)), CDbl((endPoint.Latitude - startPoint.Latitude))) * 180 / Math.PI
+            Me.courseField = Math.Atan2(endPoint.Longitude - startPoint.Longitude, endPoint.Latitude - startPoint.Latitude) * 180 / Math.PI
         End Sub
 
         ''' <summary>
@@ -44,8 +44,7 @@ Namespace MAP
             End If
             ' This is the fraction of the leg already covered.
             Dim time As Double = currentFlightTime / Me.FlightTime
-            Dim geoPoint As New GeoPoint(Me.startPointField.Latitude + (time * (Me.endPointField.Latitude - Me.startPointField.Latitude)), Me.startPointField.Longitude + (time * (Me.endPointField.Longitude - Me.startPointField.Longitude)))
-            Return geoPoint
+            Return New GeoPoint(Me.startPointField.Latitude + (time * (Me.endPointField.Latitude - Me.startPointField.Latitude)), Me.startPointField.Longitude + (time * (Me.endPointField.Longitude - Me.startPointField.Longitude)))
         End Function
 
 
