@@ -86,7 +86,7 @@ internal unsafe partial class Module1
 
     internal static unsafe void RemoveAllServerNames(DataProvider.SystemList.System* system)
     {
-        bow((ju*)((byte*)system + 20), 0, -1);
+        bow((StringArray*)((byte*)system + 20), 0, -1);
     }
 
     internal static unsafe int GetServerCount(DataProvider.SystemList.System* system)
@@ -94,7 +94,7 @@ internal unsafe partial class Module1
         return *(int*)((byte*)system + 28);
     }
 
-    internal static unsafe void GetServerName(DataProvider.SystemList.System* system, int pos, ATL.bn* strServerName)
+    internal static unsafe void GetServerName(DataProvider.SystemList.System* system, int pos, ATL.CString* strServerName)
     {
         // An index outside 0 to count-1 leaves strServerName untouched and raises no error, so
         // callers cannot tell a miss from a hit.
@@ -104,7 +104,7 @@ internal unsafe partial class Module1
             {
                 // The server names are stored as 4-byte entries starting at the address held at
                 // offset 24. Entry 3, for example, is 12 bytes past that base.
-                cer(strServerName, (ATL.bn*)(pos * 4 + *(int*)((byte*)system + 24)));
+                cer(strServerName, (ATL.CString*)(pos * 4 + *(int*)((byte*)system + 24)));
             }
             else
             {
@@ -127,7 +127,7 @@ internal unsafe partial class Module1
 
     internal static unsafe void DestructEvent(DataProvider.Event* evt)
     {
-        ceq((ATL.bn*)evt);
+        ceq((ATL.CString*)evt);
     }
 
     internal static unsafe bool HasAllInterfaces(DataProvider* provider)
@@ -142,7 +142,7 @@ internal unsafe partial class Module1
             && *(int*)(p + 88) != 0;
     }
 
-    internal static unsafe void DestructCharBuffer(ATL.fm* buffer)
+    internal static unsafe void DestructCharBuffer(ATL.CharBuffer* buffer)
     {
         // The buffer starts with a pointer that either points at its own inline storage (offset 4)
         // or at heap memory. Only the heap case is freed, so the inline case must never reach
@@ -153,12 +153,12 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static unsafe sbyte* GetCharBuffer(ATL.fm* buffer)
+    internal static unsafe sbyte* GetCharBuffer(ATL.CharBuffer* buffer)
     {
         return (sbyte*)*(int*)buffer;
     }
 
-    internal static unsafe sbyte* AllocateCharBuffer(ATL.fm* buffer, uint nElements)
+    internal static unsafe sbyte* AllocateCharBuffer(ATL.CharBuffer* buffer, uint nElements)
     {
         uint size = 0u;
         ulong bytes = nElements;
@@ -170,7 +170,7 @@ internal unsafe partial class Module1
         }
         else
         {
-            atc(-2147024362);
+            AtlThrow(-2147024362);
         }
         // Requests of 128 bytes or fewer use the inline storage. Larger ones go to malloc and must
         // later be released through DestructCharBuffer.
@@ -185,7 +185,7 @@ internal unsafe partial class Module1
         return (sbyte*)*(int*)buffer;
     }
 
-    internal static unsafe void DestructWideBuffer(ATL.fn* buffer)
+    internal static unsafe void DestructWideBuffer(ATL.WideBuffer* buffer)
     {
         if (*(int*)buffer != (int)((byte*)buffer + 4))
         {
@@ -193,12 +193,12 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static unsafe char* GetWideBuffer(ATL.fn* buffer)
+    internal static unsafe char* GetWideBuffer(ATL.WideBuffer* buffer)
     {
         return (char*)*(int*)buffer;
     }
 
-    internal static unsafe char* AllocateWideBuffer(ATL.fn* buffer, uint nElements)
+    internal static unsafe char* AllocateWideBuffer(ATL.WideBuffer* buffer, uint nElements)
     {
         uint size = 0u;
         // The size is counted in bytes, two per wide char. 64 chars is 128 bytes and fits inline,
@@ -212,7 +212,7 @@ internal unsafe partial class Module1
         }
         else
         {
-            atc(-2147024362);
+            AtlThrow(-2147024362);
         }
         if (size > 128u)
         {
@@ -225,12 +225,12 @@ internal unsafe partial class Module1
         return (char*)*(int*)buffer;
     }
 
-    internal static unsafe bool StringNotEquals(ATL.bn* str1, sbyte* psz2)
+    internal static unsafe bool StringNotEquals(ATL.CString* str1, sbyte* psz2)
     {
         return cew(str1, psz2) != 0;
     }
 
-    internal static unsafe std.fc* CopyConstructWString(std.fc* str, std.fc* right)
+    internal static unsafe std.WString* CopyConstructWString(std.WString* str, std.WString* right)
     {
         *(int*)((byte*)str + 20) = 7;
         *(int*)((byte*)str + 16) = 0;
@@ -240,7 +240,7 @@ internal unsafe partial class Module1
         return str;
     }
 
-    internal static unsafe void TidyWString(std.fc* str)
+    internal static unsafe void TidyWString(std.WString* str)
     {
         // A capacity of 8 or more means the first field holds a heap pointer that must be deleted.
         // Below that, the characters are inline and nothing is freed.
@@ -253,7 +253,7 @@ internal unsafe partial class Module1
         *(short*)str = 0;
     }
 
-    internal static unsafe uint GetWStringLength(std.fc* str)
+    internal static unsafe uint GetWStringLength(std.WString* str)
     {
         // The length is in wide chars and excludes the terminator.
         return (uint)*(int*)((byte*)str + 16);
@@ -271,7 +271,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe hy* ConstructMessageProviderPtr(hy* ptr, int nullValue)
+    internal static unsafe MessageProviderPtr* ConstructMessageProviderPtr(MessageProviderPtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -281,7 +281,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe mp.IEEMessageProvider* GetMessageProvider(hy* ptr)
+    internal static unsafe mp.IEEMessageProvider* GetMessageProvider(MessageProviderPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         // A null interface is turned into a COM error instead of being dereferenced by the caller.
@@ -292,7 +292,7 @@ internal unsafe partial class Module1
         return (mp.IEEMessageProvider*)value;
     }
 
-    internal static unsafe bool MessageProviderPtrNotEqualsNull(hy* ptr, int nullValue)
+    internal static unsafe bool MessageProviderPtrNotEqualsNull(MessageProviderPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -301,7 +301,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe hz* ConstructProfilePtr(hz* ptr, int nullValue)
+    internal static unsafe ProfilePtr* ConstructProfilePtr(ProfilePtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -311,7 +311,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe tc.IEEProfile* GetProfile(hz* ptr)
+    internal static unsafe tc.IEEProfile* GetProfile(ProfilePtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -321,7 +321,7 @@ internal unsafe partial class Module1
         return (tc.IEEProfile*)value;
     }
 
-    internal static unsafe bool ProfilePtrNotEqualsNull(hz* ptr, int nullValue)
+    internal static unsafe bool ProfilePtrNotEqualsNull(ProfilePtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -333,19 +333,19 @@ internal unsafe partial class Module1
     /// <summary>
     /// This constructor accepts no null argument, so it never raises an error.
     /// </summary>
-    internal static unsafe ia* ConstructStatDataPtr(ia* ptr)
+    internal static unsafe StatDataPtr* ConstructStatDataPtr(StatDataPtr* ptr)
     {
         *(int*)ptr = 0;
         return ptr;
     }
 
-    internal static unsafe sd.IEEStatData* GetStatData(ia* ptr)
+    internal static unsafe sd.IEEStatData* GetStatData(StatDataPtr* ptr)
     {
         // Unlike the other accessors, this returns null without raising an error.
         return (sd.IEEStatData*)*(int*)ptr;
     }
 
-    internal static unsafe bool StatDataPtrNotEqualsNull(ia* ptr, int nullValue)
+    internal static unsafe bool StatDataPtrNotEqualsNull(StatDataPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -354,7 +354,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe ib* ConstructCellNameToolPtr(ib* ptr, int nullValue)
+    internal static unsafe CellNameToolPtr* ConstructCellNameToolPtr(CellNameToolPtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -364,7 +364,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe cnt.IEECellNameTool* GetCellNameTool(ib* ptr)
+    internal static unsafe cnt.IEECellNameTool* GetCellNameTool(CellNameToolPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -374,7 +374,7 @@ internal unsafe partial class Module1
         return (cnt.IEECellNameTool*)value;
     }
 
-    internal static unsafe bool CellNameToolPtrNotEqualsNull(ib* ptr, int nullValue)
+    internal static unsafe bool CellNameToolPtrNotEqualsNull(CellNameToolPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -383,7 +383,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe ic* ConstructAttributeHandlerPtr(ic* ptr, int nullValue)
+    internal static unsafe AttributeHandlerPtr* ConstructAttributeHandlerPtr(AttributeHandlerPtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -393,7 +393,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe atrh.IEEAttributeHandler* GetAttributeHandler(ic* ptr)
+    internal static unsafe atrh.IEEAttributeHandler* GetAttributeHandler(AttributeHandlerPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -403,7 +403,7 @@ internal unsafe partial class Module1
         return (atrh.IEEAttributeHandler*)value;
     }
 
-    internal static unsafe bool AttributeHandlerPtrNotEqualsNull(ic* ptr, int nullValue)
+    internal static unsafe bool AttributeHandlerPtrNotEqualsNull(AttributeHandlerPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -412,7 +412,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe ig* ConstructMsgPtr(ig* ptr, int nullValue)
+    internal static unsafe MsgPtr* ConstructMsgPtr(MsgPtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -422,7 +422,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe bool MsgPtrNotEqualsNull(ig* ptr, int nullValue)
+    internal static unsafe bool MsgPtrNotEqualsNull(MsgPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -431,14 +431,14 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe IMsg** GetMsgAddress(ig* ptr)
+    internal static unsafe IMsg** GetMsgAddress(MsgPtr* ptr)
     {
         // The address of the slot is handed out so that a COM call can write a new interface into
         // it. Any pointer already stored there is overwritten, not released here.
         return (IMsg**)ptr;
     }
 
-    internal static unsafe fg* ConstructEnumUnknownPtr(fg* ptr, int nullValue)
+    internal static unsafe EnumUnknownPtr* ConstructEnumUnknownPtr(EnumUnknownPtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -448,14 +448,14 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe IEnumUnknown* GetEnumUnknownRaw(fg* ptr)
+    internal static unsafe IEnumUnknown* GetEnumUnknownRaw(EnumUnknownPtr* ptr)
     {
         // The raw accessor returns null without raising an error. Use GetEnumUnknown when null
         // must be treated as failure.
         return (IEnumUnknown*)*(int*)ptr;
     }
 
-    internal static unsafe IEnumUnknown* GetEnumUnknown(fg* ptr)
+    internal static unsafe IEnumUnknown* GetEnumUnknown(EnumUnknownPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -465,12 +465,12 @@ internal unsafe partial class Module1
         return (IEnumUnknown*)value;
     }
 
-    internal static unsafe bool EnumUnknownPtrIsValid(fg* ptr)
+    internal static unsafe bool EnumUnknownPtrIsValid(EnumUnknownPtr* ptr)
     {
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe bool EnumUnknownPtrNotEqualsNull(fg* ptr, int nullValue)
+    internal static unsafe bool EnumUnknownPtrNotEqualsNull(EnumUnknownPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -479,43 +479,43 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe int LookupEvent(ff* map, sbyte* key, DataProvider.Event** rValue)
+    internal static unsafe int LookupEvent(EventMap* map, sbyte* key, DataProvider.Event** rValue)
     {
         // This follows CMapStringToPtr::Lookup and returns nonzero only when the key is present,
         // in which case rValue is filled in.
-        return cfy((CMapStringToPtr*)map, key, (void**)rValue);
+        return CMapStringToPtrLookup((CMapStringToPtr*)map, key, (void**)rValue);
     }
 
-    internal static unsafe void GetNextEvent(ff* map, __POSITION** rPosition, ATL.bn* rKey, DataProvider.Event** rValue)
+    internal static unsafe void GetNextEvent(EventMap* map, __POSITION** rPosition, ATL.CString* rKey, DataProvider.Event** rValue)
     {
-        cgb((CMapStringToPtr*)map, rPosition, rKey, (void**)rValue);
+        CMapStringToPtrGetNextAssoc((CMapStringToPtr*)map, rPosition, rKey, (void**)rValue);
     }
 
-    internal static unsafe std.ii* GetEventListBegin(std.ih* list, std.ii* result)
+    internal static unsafe std.EventListUncheckedIterator* GetEventListBegin(std.EventList* list, std.EventListUncheckedIterator* result)
     {
         *(int*)result = *(int*)list;
         return result;
     }
 
-    internal static unsafe std.ij* ConstructEventListIterator(std.ij* iterator)
+    internal static unsafe std.EventListIterator* ConstructEventListIterator(std.EventListIterator* iterator)
     {
         *(int*)iterator = 0;
         return iterator;
     }
 
-    internal static unsafe bool EventListIteratorNotEquals(std.ij* iterator, std.ij* right)
+    internal static unsafe bool EventListIteratorNotEquals(std.EventListIterator* iterator, std.EventListIterator* right)
     {
         return *(int*)iterator != *(int*)right;
     }
 
-    internal static unsafe EventListElement* GetConstEventListElement(std.ik* iterator)
+    internal static unsafe EventListElement* GetConstEventListElement(std.EventListConstIterator* iterator)
     {
         // A list node holds the next pointer at 0 and the previous pointer at 4, and the element
         // value starts at offset 8.
         return (EventListElement*)(*(int*)iterator + 8);
     }
 
-    internal static unsafe std.il* ConstructIntVector(std.il* vector)
+    internal static unsafe std.IntVector* ConstructIntVector(std.IntVector* vector)
     {
         *(int*)vector = 0;
         *(int*)((byte*)vector + 4) = 0;
@@ -523,7 +523,7 @@ internal unsafe partial class Module1
         return vector;
     }
 
-    internal static unsafe void TidyIntVector(std.il* vector)
+    internal static unsafe void TidyIntVector(std.IntVector* vector)
     {
         if (*(int*)vector != 0)
         {
@@ -535,14 +535,14 @@ internal unsafe partial class Module1
         *(int*)((byte*)vector + 8) = 0;
     }
 
-    internal static unsafe uint GetIntVectorSize(std.il* vector)
+    internal static unsafe uint GetIntVectorSize(std.IntVector* vector)
     {
         // The vector stores the first, last and end pointers at 0, 4 and 8. Its size is the byte
         // distance divided by 4, so 40 bytes gives 10 ints.
         return (uint)(*(int*)((byte*)vector + 4) - *(int*)vector >> 2);
     }
 
-    internal static unsafe void PushBackInt(std.il* vector, int* value)
+    internal static unsafe void PushBackInt(std.IntVector* vector, int* value)
     {
         uint last = (uint)*(int*)((byte*)vector + 4);
         // The code checks whether value points into this vector's own storage. If so, growing
@@ -559,7 +559,7 @@ internal unsafe partial class Module1
             }
             // The source is re-read from the possibly moved buffer using the saved index, not from
             // the old value pointer.
-            bnu((std.iz*)((byte*)vector + 12), (int*)*(int*)((byte*)vector + 4), (int*)((int)(index * 4u) + *(int*)vector));
+            bnu((std.IntAllocator*)((byte*)vector + 12), (int*)*(int*)((byte*)vector + 4), (int*)((int)(index * 4u) + *(int*)vector));
             *(int*)((byte*)vector + 4) = *(int*)((byte*)vector + 4) + 4;
         }
         else
@@ -568,14 +568,14 @@ internal unsafe partial class Module1
             {
                 bkd(vector, 1u);
             }
-            bnv((std.iz*)((byte*)vector + 12), (int*)*(int*)((byte*)vector + 4), value);
+            bnv((std.IntAllocator*)((byte*)vector + 12), (int*)*(int*)((byte*)vector + 4), value);
             *(int*)((byte*)vector + 4) = *(int*)((byte*)vector + 4) + 4;
         }
     }
 
     [SecuritySafeCritical]
     [DebuggerStepThrough]
-    internal static unsafe im* ConstructPinpointHandle(im* handle)
+    internal static unsafe PinpointHandle* ConstructPinpointHandle(PinpointHandle* handle)
     {
         // The handle is created with a null target so the native object can hold a managed
         // reference. The target is filled in later by AssignPinpoint.
@@ -586,7 +586,7 @@ internal unsafe partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal static unsafe void DestructPinpointHandle(im* handle)
+    internal static unsafe void DestructPinpointHandle(PinpointHandle* handle)
     {
         GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
         // Each handle must be freed exactly once. Zeroing the slot afterwards marks it as
@@ -597,7 +597,7 @@ internal unsafe partial class Module1
 
     [DebuggerStepThrough]
     [SecurityCritical]
-    internal static unsafe im* AssignPinpoint(im* handle, IPinpoint pinpoint)
+    internal static unsafe PinpointHandle* AssignPinpoint(PinpointHandle* handle, IPinpoint pinpoint)
     {
         GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
         // Replacing the target keeps the same handle, so nothing needs to be freed here.
@@ -606,27 +606,27 @@ internal unsafe partial class Module1
     }
 
     [SecuritySafeCritical]
-    internal static unsafe IPinpoint GetPinpoint(im* handle)
+    internal static unsafe IPinpoint GetPinpoint(PinpointHandle* handle)
     {
         GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
         return (IPinpoint)gcHandle.Target;
     }
 
     [SecuritySafeCritical]
-    internal static unsafe IPinpoint ToPinpoint(im* handle)
+    internal static unsafe IPinpoint ToPinpoint(PinpointHandle* handle)
     {
         GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
         // This behaves the same as GetPinpoint and returns null if no pinpoint has been assigned.
         return (IPinpoint)gcHandle.Target;
     }
 
-    internal static unsafe fh* ConstructMobileSystemPtr(fh* ptr)
+    internal static unsafe MobileSystemPtr* ConstructMobileSystemPtr(MobileSystemPtr* ptr)
     {
         *(int*)ptr = 0;
         return ptr;
     }
 
-    internal static unsafe fh* ConstructMobileSystemPtr(fh* ptr, int nullValue)
+    internal static unsafe MobileSystemPtr* ConstructMobileSystemPtr(MobileSystemPtr* ptr, int nullValue)
     {
         *(int*)ptr = 0;
         if (nullValue != 0)
@@ -636,7 +636,7 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe mss.IMobileSystem* GetMobileSystem(fh* ptr)
+    internal static unsafe mss.IMobileSystem* GetMobileSystem(MobileSystemPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -646,12 +646,12 @@ internal unsafe partial class Module1
         return (mss.IMobileSystem*)value;
     }
 
-    internal static unsafe bool MobileSystemPtrIsValid(fh* ptr)
+    internal static unsafe bool MobileSystemPtrIsValid(MobileSystemPtr* ptr)
     {
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe io* ConstructInformationElementsPtr(io* ptr, _variant_t* varSrc)
+    internal static unsafe InformationElementsPtr* ConstructInformationElementsPtr(InformationElementsPtr* ptr, _variant_t* varSrc)
     {
         *(int*)ptr = 0;
         int hr = bkp(ptr, varSrc);
@@ -664,13 +664,13 @@ internal unsafe partial class Module1
         return ptr;
     }
 
-    internal static unsafe tcb.IEEInformationElements* GetInformationElementsRaw(io* ptr)
+    internal static unsafe tcb.IEEInformationElements* GetInformationElementsRaw(InformationElementsPtr* ptr)
     {
         // This returns null without raising an error.
         return (tcb.IEEInformationElements*)*(int*)ptr;
     }
 
-    internal static unsafe tcb.IEEInformationElements* GetInformationElements(io* ptr)
+    internal static unsafe tcb.IEEInformationElements* GetInformationElements(InformationElementsPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -680,7 +680,7 @@ internal unsafe partial class Module1
         return (tcb.IEEInformationElements*)value;
     }
 
-    internal static unsafe bool InformationElementsPtrNotEqualsNull(io* ptr, int nullValue)
+    internal static unsafe bool InformationElementsPtrNotEqualsNull(InformationElementsPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -689,7 +689,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe tcb.IEEInformationElement* GetInformationElement(ip* ptr)
+    internal static unsafe tcb.IEEInformationElement* GetInformationElement(InformationElementPtr* ptr)
     {
         uint value = (uint)*(int*)ptr;
         if (value == 0u)
@@ -699,7 +699,7 @@ internal unsafe partial class Module1
         return (tcb.IEEInformationElement*)value;
     }
 
-    internal static unsafe bool InformationElementPtrNotEqualsNull(ip* ptr, int nullValue)
+    internal static unsafe bool InformationElementPtrNotEqualsNull(InformationElementPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -708,7 +708,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe bool InterfacePtrNotEqualsNull(iq* ptr, int nullValue)
+    internal static unsafe bool InterfacePtrNotEqualsNull(InterfacePtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -717,7 +717,7 @@ internal unsafe partial class Module1
         return *(int*)ptr != 0;
     }
 
-    internal static unsafe sbyte* AllocateCharBufferBytes(ATL.fm* buffer, uint nBytes)
+    internal static unsafe sbyte* AllocateCharBufferBytes(ATL.CharBuffer* buffer, uint nBytes)
     {
         if (nBytes > 128u)
         {
@@ -730,12 +730,12 @@ internal unsafe partial class Module1
         return (sbyte*)*(int*)buffer;
     }
 
-    internal static unsafe void FreeCharBufferHeap(ATL.fm* buffer)
+    internal static unsafe void FreeCharBufferHeap(ATL.CharBuffer* buffer)
     {
         free((void*)*(int*)buffer);
     }
 
-    internal static unsafe char* AllocateWideBufferBytes(ATL.fn* buffer, uint nBytes)
+    internal static unsafe char* AllocateWideBufferBytes(ATL.WideBuffer* buffer, uint nBytes)
     {
         if (nBytes > 128u)
         {
@@ -748,31 +748,31 @@ internal unsafe partial class Module1
         return (char*)*(int*)buffer;
     }
 
-    internal static unsafe void FreeWideBufferHeap(ATL.fn* buffer)
+    internal static unsafe void FreeWideBufferHeap(ATL.WideBuffer* buffer)
     {
         free((void*)*(int*)buffer);
     }
 
-    internal static unsafe std.ir* CopyStringAllocatorBase(std.ir* allocator, std.ir* other)
+    internal static unsafe std.StringAllocatorBase* CopyStringAllocatorBase(std.StringAllocatorBase* allocator, std.StringAllocatorBase* other)
     {
         return allocator;
     }
 
-    internal static unsafe std.ji* ConstructStringVal(std.ji* val, std.iu* allocator)
+    internal static unsafe std.StringVal* ConstructStringVal(std.StringVal* val, std.CharAllocator* allocator)
     {
         return val;
     }
 
-    internal static unsafe void DestructStringVal(std.ji* val)
+    internal static unsafe void DestructStringVal(std.StringVal* val)
     {
     }
 
-    internal static unsafe std.iu* CopyCharAllocator(std.iu* allocator, std.iu* other)
+    internal static unsafe std.CharAllocator* CopyCharAllocator(std.CharAllocator* allocator, std.CharAllocator* other)
     {
         return allocator;
     }
 
-    internal static unsafe bool MessageProviderPtrEqualsNull(hy* ptr, int nullValue)
+    internal static unsafe bool MessageProviderPtrEqualsNull(MessageProviderPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -781,7 +781,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool ProfilePtrEqualsNull(hz* ptr, int nullValue)
+    internal static unsafe bool ProfilePtrEqualsNull(ProfilePtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -790,7 +790,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool StatDataPtrEqualsNull(ia* ptr, int nullValue)
+    internal static unsafe bool StatDataPtrEqualsNull(StatDataPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -799,7 +799,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool CellNameToolPtrEqualsNull(ib* ptr, int nullValue)
+    internal static unsafe bool CellNameToolPtrEqualsNull(CellNameToolPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -808,7 +808,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool AttributeHandlerPtrEqualsNull(ic* ptr, int nullValue)
+    internal static unsafe bool AttributeHandlerPtrEqualsNull(AttributeHandlerPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -817,7 +817,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool MsgPtrEqualsNull(ig* ptr, int nullValue)
+    internal static unsafe bool MsgPtrEqualsNull(MsgPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -826,7 +826,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool EnumUnknownPtrEqualsNull(fg* ptr, int nullValue)
+    internal static unsafe bool EnumUnknownPtrEqualsNull(EnumUnknownPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -835,7 +835,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe void DestructEventList(std.ih* list)
+    internal static unsafe void DestructEventList(std.EventList* list)
     {
         bld(list);
     }
@@ -845,55 +845,55 @@ internal unsafe partial class Module1
         delete((void*)*(int*)list);
     }
 
-    internal static unsafe std.jk._Node** GetNextNode(std.jk._Node* node)
+    internal static unsafe std.EventListVal._Node** GetNextNode(std.EventListVal._Node* node)
     {
-        return (std.jk._Node**)node;
+        return (std.EventListVal._Node**)node;
     }
 
-    internal static unsafe std.iw* ConstructNodeAllocator(std.iw* allocator)
-    {
-        return allocator;
-    }
-
-    internal static unsafe std.iw* ConstructNodeAllocator(std.iw* allocator, std.iw* other)
+    internal static unsafe std.NodeAllocator* ConstructNodeAllocator(std.NodeAllocator* allocator)
     {
         return allocator;
     }
 
-    internal static unsafe bool EventListIteratorEquals(std.ij* iterator, std.ij* right)
+    internal static unsafe std.NodeAllocator* ConstructNodeAllocator(std.NodeAllocator* allocator, std.NodeAllocator* other)
+    {
+        return allocator;
+    }
+
+    internal static unsafe bool EventListIteratorEquals(std.EventListIterator* iterator, std.EventListIterator* right)
     {
         return *(int*)iterator == *(int*)right;
     }
 
-    internal static unsafe std.ik* ConstructConstEventListIterator(std.ik* iterator)
+    internal static unsafe std.EventListConstIterator* ConstructConstEventListIterator(std.EventListConstIterator* iterator)
     {
         *(int*)iterator = 0;
         return iterator;
     }
 
-    internal static unsafe EventListElement* GetEventListElement(std.ik* iterator)
+    internal static unsafe EventListElement* GetEventListElement(std.EventListConstIterator* iterator)
     {
         return (EventListElement*)(*(int*)iterator + 8);
     }
 
-    internal static unsafe std.jl* GetIntVectorBegin(std.il* vector, std.jl* result)
+    internal static unsafe std.IntVectorIterator* GetIntVectorBegin(std.IntVector* vector, std.IntVectorIterator* result)
     {
         *(int*)result = *(int*)vector;
         return result;
     }
 
-    internal static unsafe std.jl* GetIntVectorEnd(std.il* vector, std.jl* result)
+    internal static unsafe std.IntVectorIterator* GetIntVectorEnd(std.IntVector* vector, std.IntVectorIterator* result)
     {
         *(int*)result = *(int*)((byte*)vector + 4);
         return result;
     }
 
-    internal static unsafe bool IsInsideIntVector(std.il* vector, int* ptr)
+    internal static unsafe bool IsInsideIntVector(std.IntVector* vector, int* ptr)
     {
         return (uint)ptr < (uint)*(int*)((byte*)vector + 4) && (uint)*(int*)vector <= (uint)ptr;
     }
 
-    internal static unsafe void DestroyIntVector(std.il* vector)
+    internal static unsafe void DestroyIntVector(std.IntVector* vector)
     {
         if (*(int*)vector != 0)
         {
@@ -905,11 +905,11 @@ internal unsafe partial class Module1
         *(int*)((byte*)vector + 8) = 0;
     }
 
-    internal static unsafe void OrphanIntVectorRange(std.il* vector, int* first, int* last)
+    internal static unsafe void OrphanIntVectorRange(std.IntVector* vector, int* first, int* last)
     {
     }
 
-    internal static unsafe std.jm* ConstructIntVectorVal(std.jm* val, std.iz* allocator)
+    internal static unsafe std.IntVectorVal* ConstructIntVectorVal(std.IntVectorVal* val, std.IntAllocator* allocator)
     {
         *(int*)val = 0;
         *(int*)((byte*)val + 4) = 0;
@@ -917,27 +917,27 @@ internal unsafe partial class Module1
         return val;
     }
 
-    internal static unsafe void DestructIntVectorVal(std.jm* val)
+    internal static unsafe void DestructIntVectorVal(std.IntVectorVal* val)
     {
     }
 
-    internal static unsafe std.iz* ConstructIntAllocator(std.iz* allocator)
-    {
-        return allocator;
-    }
-
-    internal static unsafe std.iz* ConstructIntAllocator(std.iz* allocator, std.iz* other)
+    internal static unsafe std.IntAllocator* ConstructIntAllocator(std.IntAllocator* allocator)
     {
         return allocator;
     }
 
-    internal static unsafe std.ii* ConstructEventListUncheckedIterator(std.ii* iterator, std.jk._Node* node, std.jj* list)
+    internal static unsafe std.IntAllocator* ConstructIntAllocator(std.IntAllocator* allocator, std.IntAllocator* other)
+    {
+        return allocator;
+    }
+
+    internal static unsafe std.EventListUncheckedIterator* ConstructEventListUncheckedIterator(std.EventListUncheckedIterator* iterator, std.EventListVal._Node* node, std.jj* list)
     {
         *(int*)iterator = (int)node;
         return iterator;
     }
 
-    internal static unsafe bool InformationElementsPtrEqualsNull(io* ptr, int nullValue)
+    internal static unsafe bool InformationElementsPtrEqualsNull(InformationElementsPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -946,7 +946,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool InformationElementPtrEqualsNull(ip* ptr, int nullValue)
+    internal static unsafe bool InformationElementPtrEqualsNull(InformationElementPtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -955,7 +955,7 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe bool InterfacePtrEqualsNull(iq* ptr, int nullValue)
+    internal static unsafe bool InterfacePtrEqualsNull(InterfacePtr* ptr, int nullValue)
     {
         if (nullValue != 0)
         {
@@ -964,28 +964,28 @@ internal unsafe partial class Module1
         return *(int*)ptr == 0;
     }
 
-    internal static unsafe void AllocateCharBufferOnHeap(ATL.fm* buffer, uint nBytes)
+    internal static unsafe void AllocateCharBufferOnHeap(ATL.CharBuffer* buffer, uint nBytes)
     {
         // A failed malloc raises an error, so the buffer pointer is never left null.
         sbyte* memory = (sbyte*)malloc(nBytes);
         if (memory == null)
         {
-            atc(-2147024882);
+            AtlThrow(-2147024882);
         }
         *(int*)buffer = (int)memory;
     }
 
-    internal static unsafe void AllocateWideBufferOnHeap(ATL.fn* buffer, uint nBytes)
+    internal static unsafe void AllocateWideBufferOnHeap(ATL.WideBuffer* buffer, uint nBytes)
     {
         char* memory = (char*)malloc(nBytes);
         if (memory == null)
         {
-            atc(-2147024882);
+            AtlThrow(-2147024882);
         }
         *(int*)buffer = (int)memory;
     }
 
-    internal static unsafe void SetWStringEnd(std.fc* str, uint newSize)
+    internal static unsafe void SetWStringEnd(std.WString* str, uint newSize)
     {
         *(int*)((byte*)str + 16) = (int)newSize;
         char* chars;
@@ -1002,60 +1002,60 @@ internal unsafe partial class Module1
         *(short*)((byte*)chars + newSize * 2u) = 0;
     }
 
-    internal static unsafe void DeallocateChars(std.iu* allocator, char* ptr, uint count)
+    internal static unsafe void DeallocateChars(std.CharAllocator* allocator, char* ptr, uint count)
     {
         delete((void*)ptr);
     }
 
-    internal static unsafe std.jk._Node** GetPrevNode(std.jk._Node* node)
+    internal static unsafe std.EventListVal._Node** GetPrevNode(std.EventListVal._Node* node)
     {
         // The previous pointer sits at offset 4, after the next pointer at 0.
-        return (std.jk._Node**)((byte*)node + 4);
+        return (std.EventListVal._Node**)((byte*)node + 4);
     }
 
-    internal static unsafe EventListElement* GetNodeValue(std.jk._Node* node)
+    internal static unsafe EventListElement* GetNodeValue(std.EventListVal._Node* node)
     {
         return (EventListElement*)((byte*)node + 8);
     }
 
-    internal static unsafe std.jk* ConstructEventListVal(std.jk* val, std.iw* allocator)
+    internal static unsafe std.EventListVal* ConstructEventListVal(std.EventListVal* val, std.NodeAllocator* allocator)
     {
         return val;
     }
 
-    internal static unsafe void DeallocateNode(std.jo* allocator, std.jk._Node* ptr, uint count)
+    internal static unsafe void DeallocateNode(std.jo* allocator, std.EventListVal._Node* ptr, uint count)
     {
         delete((void*)ptr);
     }
 
-    internal static unsafe std.jk._Node* AllocateNodes(std.jo* allocator, uint count)
+    internal static unsafe std.EventListVal._Node* AllocateNodes(std.jo* allocator, uint count)
     {
         return bob(count, 0);
     }
 
-    internal static unsafe std.ij* ConstructEventListIterator(std.ij* iterator, std.jk._Node* node, std.jj* list)
+    internal static unsafe std.EventListIterator* ConstructEventListIterator(std.EventListIterator* iterator, std.EventListVal._Node* node, std.jj* list)
     {
         *(int*)iterator = (int)node;
         return iterator;
     }
 
-    internal static unsafe uint GetIntVectorCapacity(std.il* vector)
+    internal static unsafe uint GetIntVectorCapacity(std.IntVector* vector)
     {
         // Capacity is the distance from first to end divided by 4.
         return (uint)(*(int*)((byte*)vector + 8) - *(int*)vector >> 2);
     }
 
-    internal static unsafe uint GetIntVectorMaxSize(std.il* vector)
+    internal static unsafe uint GetIntVectorMaxSize(std.IntVector* vector)
     {
         // This limit is the largest int count whose byte size still fits in 32 bits.
         return 1073741823u;
     }
 
-    internal static unsafe void DestroyIntRange(std.il* vector, int* first, int* last)
+    internal static unsafe void DestroyIntRange(std.IntVector* vector, int* first, int* last)
     {
     }
 
-    internal static unsafe uint GetIntVectorGrowTo(std.il* vector, uint count)
+    internal static unsafe uint GetIntVectorGrowTo(std.IntVector* vector, uint count)
     {
         uint grown;
         uint capacity = (uint)(*(int*)((byte*)vector + 8) - *(int*)vector >> 2);
@@ -1081,81 +1081,81 @@ internal unsafe partial class Module1
         return result;
     }
 
-    internal static unsafe void DeallocateInts(std.iz* allocator, int* ptr, uint count)
+    internal static unsafe void DeallocateInts(std.IntAllocator* allocator, int* ptr, uint count)
     {
         delete((void*)ptr);
     }
 
-    internal static unsafe std.jl* ConstructIntVectorIterator(std.jl* iterator, int* ptr, std._Container_base0* vector)
+    internal static unsafe std.IntVectorIterator* ConstructIntVectorIterator(std.IntVectorIterator* iterator, int* ptr, std._Container_base0* vector)
     {
         *(int*)iterator = (int)ptr;
         return iterator;
     }
 
-    internal static unsafe bool IntVectorConstIteratorNotEquals(std.br* iterator, std.br* right)
+    internal static unsafe bool IntVectorConstIteratorNotEquals(std.IntVectorConstIterator* iterator, std.IntVectorConstIterator* right)
     {
         return *(int*)iterator != *(int*)right;
     }
 
-    internal static unsafe uint GetWStringMaxSize(std.fc* str)
+    internal static unsafe uint GetWStringMaxSize(std.WString* str)
     {
         // The string size limit leaves room for the terminator.
         return 2147483646u;
     }
 
-    internal static unsafe std.ik* ConstructConstEventListIterator(std.ik* iterator, std.jk._Node* node, std.jj* list)
+    internal static unsafe std.EventListConstIterator* ConstructConstEventListIterator(std.EventListConstIterator* iterator, std.EventListVal._Node* node, std.jj* list)
     {
         *(int*)iterator = (int)node;
         return iterator;
     }
 
-    internal static unsafe int* AllocateInts(std.iz* allocator, uint count)
+    internal static unsafe int* AllocateInts(std.IntAllocator* allocator, uint count)
     {
         return boe(count, 0);
     }
 
-    internal static unsafe uint GetIntAllocatorMaxSize(std.iz* allocator)
+    internal static unsafe uint GetIntAllocatorMaxSize(std.IntAllocator* allocator)
     {
         return 1073741823u;
     }
 
-    internal static unsafe std.br* ConstructIntVectorConstIterator(std.br* iterator, int* ptr, std._Container_base0* vector)
+    internal static unsafe std.IntVectorConstIterator* ConstructIntVectorConstIterator(std.IntVectorConstIterator* iterator, int* ptr, std._Container_base0* vector)
     {
         *(int*)iterator = (int)ptr;
         return iterator;
     }
 
-    internal static unsafe bool IntVectorConstIteratorEquals(std.br* iterator, std.br* right)
+    internal static unsafe bool IntVectorConstIteratorEquals(std.IntVectorConstIterator* iterator, std.IntVectorConstIterator* right)
     {
         return *(int*)iterator == *(int*)right;
     }
 
-    internal static unsafe char* AllocateChars(std.iu* allocator, uint count)
+    internal static unsafe char* AllocateChars(std.CharAllocator* allocator, uint count)
     {
         return bof(count, 0);
     }
 
-    internal static unsafe uint GetCharAllocatorMaxSize(std.iu* allocator)
+    internal static unsafe uint GetCharAllocatorMaxSize(std.CharAllocator* allocator)
     {
         return 2147483647u;
     }
 
-    internal static unsafe void CheckIntVectorConstIteratorCompat(std.br* iterator, std.br* other)
+    internal static unsafe void CheckIntVectorConstIteratorCompat(std.IntVectorConstIterator* iterator, std.IntVectorConstIterator* other)
     {
     }
 
-    internal static unsafe int GetInfoElementArrayUpperBound(jt* array)
+    internal static unsafe int GetInfoElementArrayUpperBound(InfoElementArray* array)
     {
         // The upper bound is size minus 1, so an empty array gives -1.
         return *(int*)((byte*)array + 8) - 1;
     }
 
-    internal static unsafe void RemoveAllInfoElements(jt* array)
+    internal static unsafe void RemoveAllInfoElements(InfoElementArray* array)
     {
         bou(array, 0, -1);
     }
 
-    internal static unsafe DataProvider.SystemList.System.Ie** GetInfoElementAt(jt* array, int nIndex)
+    internal static unsafe DataProvider.SystemList.System.Ie** GetInfoElementAt(InfoElementArray* array, int nIndex)
     {
         // An index outside 0 to size-1 throws instead of returning a pointer. Elements are 4-byte
         // pointers starting at the address held at offset 4.
@@ -1167,7 +1167,7 @@ internal unsafe partial class Module1
         return null;
     }
 
-    internal static unsafe void SerializeInfoElements(jt* array, CArchive* archive)
+    internal static unsafe void SerializeInfoElements(InfoElementArray* array, CArchive* archive)
     {
         // Bit 0 of the archive flags marks loading. When it is clear, the array is being stored
         // and its count is written first.
@@ -1186,17 +1186,17 @@ internal unsafe partial class Module1
         bov(archive, (DataProvider.SystemList.System.Ie**)*(int*)((byte*)array + 4), *(int*)((byte*)array + 8));
     }
 
-    internal static unsafe int GetStringArraySize(ju* array)
+    internal static unsafe int GetStringArraySize(StringArray* array)
     {
         return *(int*)((byte*)array + 8);
     }
 
-    internal static unsafe void RemoveAllStrings(ju* array)
+    internal static unsafe void RemoveAllStrings(StringArray* array)
     {
         bow(array, 0, -1);
     }
 
-    internal static unsafe int AddString(ju* array, ATL.bn* newElement)
+    internal static unsafe int AddString(StringArray* array, ATL.CString* newElement)
     {
         // The new string is appended at the current end, so its index equals the old size. Adding
         // to an empty array returns 0.
